@@ -1,0 +1,60 @@
+Imports System.Data.SQLite
+
+Class DatabaseUtil
+
+    Public Conn As System.Data.OleDb.OleDbConnection
+    Public ConnSql As System.Data.SqlClient.SqlConnection
+
+    Public Adapter1 As System.Data.OleDb.OleDbDataAdapter
+    Public Da_MSSQL As System.Data.SqlClient.SqlDataAdapter
+    Public sqliteconn As SQLiteConnection
+    Public da As SQLiteDataAdapter
+
+    Public OperationType As String = ""
+
+
+
+    ''' <summary>
+    ''' Builds the connection object for the chosen backend. "Access2007" sets Conn and "SQLite"
+    ''' sets the private sqlite_connection. "MSSQL" and any unknown type change nothing. Errors are
+    ''' shown in a message box and are not rethrown.
+    ''' </summary>
+    Public Sub createConnectionString(DBType As String, DBConn As String)
+        Try
+            Select Case DBType
+
+                Case "Access2007"
+                    Dim oleBuilder As New System.Data.OleDb.OleDbConnectionStringBuilder
+                    oleBuilder.ConnectionString = DBConn
+                    oleBuilder("Jet OLEDB:Database Password") = "<DATABASE_PASSWORD>"
+                    Conn = New System.Data.OleDb.OleDbConnection(oleBuilder.ConnectionString)
+
+                Case "MSSQL"
+
+                Case "SQLite"
+                    initSQLiteConnection(DBConn)
+
+            End Select
+
+        Catch ex As Exception
+            MessageBox.Show("DatabaseUtil Exception - 45. " + ex.Message, MainForm.APP_Title)
+        End Try
+    End Sub
+
+
+    Dim sqlite_connection As SQLiteConnection
+    Private Sub initSQLiteConnection(file As String)
+        Try
+
+            ' This only creates the connection object and does not open it. The public sqliteconn
+            ' field is not set here.
+            sqlite_connection = New SQLiteConnection("Data Source=" + file + ";Version=3")
+
+
+        Catch ex As Exception
+            MessageBox.Show("DatabaseUtil Exception - DatabaseUtil. " + ex.Message, MainForm.APP_Title)
+        End Try
+    End Sub
+
+
+End Class
