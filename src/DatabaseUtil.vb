@@ -56,5 +56,37 @@ Class DatabaseUtil
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Runs a query on the connection createConnectionString built. The values are bound in
+    ''' order to @p0, @p1 and so on.
+    ''' </summary>
+    Public Function getDataTable(ByVal sql As String, ByVal ParamArray values() As Object) As DataTable
+        Dim dt As New DataTable
+        da = New SQLiteDataAdapter(createCommand(sql, values))
+        da.Fill(dt)
+        Return dt
+    End Function
+
+    ''' <summary>
+    ''' Runs a command, or a script of several, with its values bound as in getDataTable.
+    ''' </summary>
+    Public Function ExecuteNonQuery(ByVal sql As String, ByVal ParamArray values() As Object) As Integer
+        Using cmd As SQLiteCommand = createCommand(sql, values)
+            sqlite_connection.Open()
+            Try
+                Return cmd.ExecuteNonQuery()
+            Finally
+                sqlite_connection.Close()
+            End Try
+        End Using
+    End Function
+
+    Private Function createCommand(ByVal sql As String, ByVal values() As Object) As SQLiteCommand
+        Dim cmd As New SQLiteCommand(sql, sqlite_connection)
+        For i As Integer = 0 To values.Length - 1
+            cmd.Parameters.AddWithValue("@p" & i, values(i))
+        Next
+        Return cmd
+    End Function
 
 End Class
