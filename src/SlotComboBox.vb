@@ -85,7 +85,7 @@ Public Class SlotComboBox
         ComboBox1.ValueMember = "value"
 
         ' Set after binding so the value is looked up in the bound table.
-        ComboBox1.SelectedValue = MeterSlotType.Gen
+        ComboBox1.SelectedValue = CInt(MeterSlotType.Gen)
 
         ' Set the DropDownWidth.
         Dim g As System.Drawing.Graphics = Me.CreateGraphics()
