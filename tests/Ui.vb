@@ -57,14 +57,20 @@ Friend Module Ui
     Function Answering(ByVal action As Action, Optional ByVal answer As Action(Of Form) = Nothing) As List(Of String)
         Dim said As New List(Of String)
         Dim handled As New HashSet(Of Form)
+        Dim failed As Exception = Nothing
         Dim timer As New Windows.Forms.Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
                                        If f.Modal AndAlso f.Visible AndAlso handled.Add(f) Then
                                            Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                                            said.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
-                                           If answer IsNot Nothing Then answer(f)
-                                           If f.Visible Then f.Close()
+                                           Try
+                                               If answer IsNot Nothing Then answer(f)
+                                           Catch ex As Exception
+                                               failed = ex
+                                           Finally
+                                               If f.Visible Then f.Close()
+                                           End Try
                                        End If
                                    Next
                                End Sub
@@ -74,6 +80,7 @@ Friend Module Ui
         Finally
             timer.Dispose()
         End Try
+        If failed IsNot Nothing Then Throw New Exception(failed.Message, failed)
         Return said
     End Function
 
