@@ -54,4 +54,20 @@ Public Class ChartPageTests
                      End Sub)
     End Sub
 
+    <Fact>
+    Public Sub ConditionPanel_RangeChoicesSetHideOrFreeThePickers()
+        WithMainForm(Sub(frm)
+                         frm.TabControl1.SelectedTab = frm.tp_Chart
+                         Dim c As BGDataCondition = CType(frm.tp_Chart.Controls(0), BGChartScatter).BgDataCondition1
+                         Choose(c.CB_Date_Range, 3)
+                         Assert.Equal({Today.AddMonths(-6), Today}, {c.DTP_BGFrom.Value.Date, c.DTP_BGTo.Value.Date})
+                         Assert.False(c.DTP_BGFrom.Enabled)
+                         Choose(c.CB_Date_Range, 99)
+                         Assert.False(c.DTP_BGTo.Visible)
+                         Choose(c.CB_Date_Range, 100)
+                         Assert.True(c.DTP_BGTo.Visible AndAlso c.DTP_BGFrom.Enabled)
+                         Assert.Equal({0, 1, 2, 3, 99}, c.cb_MP_Type.Items.Cast(Of DataRowView).Select(Function(r) CInt(r(1))))
+                     End Sub)
+    End Sub
+
 End Class
