@@ -220,6 +220,7 @@ Partial Class BPDataCondition
         Me.Name = "BPDataCondition"
         Me.Size = New System.Drawing.Size(697, 165)
         AddHandler Load, AddressOf BPDataCondition_Load
+        AddHandler Invalidated, AddressOf BPDataCondition_Invalidated
         GroupBox1.ResumeLayout(False)
         GroupBox1.PerformLayout()
         Me.ResumeLayout(False)

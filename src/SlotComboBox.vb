@@ -13,7 +13,7 @@ Public Class SlotComboBox
         ' 在 InitializeComponent() 呼叫之後加入任何初始設定。
 
     End Sub
-    Private Sub SlotComboBox_Invalidated(ByVal sender As Object, ByVal e As System.Windows.Forms.InvalidateEventArgs)
+    Private Sub SlotComboBox_Invalidated(ByVal sender As Object, ByVal e As System.Windows.Forms.InvalidateEventArgs) Handles Me.Invalidated
         ComboBox1.Top = 0
         ComboBox1.Left = 0
         ComboBox1.Width = Me.Width
