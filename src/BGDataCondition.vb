@@ -16,16 +16,16 @@ Public Class BGDataCondition
 
     Public Property ConditionType As DataConditionType
 
-    Friend lb_Date As New Label With {.Location = New Point(6, 12), .AutoSize = True}
+    Friend lb_Date As New Label With {.Location = New Point(6, 12), .AutoSize = True, .ForeColor = Color.White}
     Friend WithEvents CB_Date_Range As New ComboBox With {.Location = New Point(150, 8), .Width = 148, .DropDownStyle = ComboBoxStyle.DropDownList}
     Friend DTP_BGFrom As New DateTimePicker With {.Location = New Point(306, 8), .Width = 110, .Format = DateTimePickerFormat.Custom}
-    Friend Label3 As New Label With {.Location = New Point(420, 12), .AutoSize = True, .Text = "~"}
+    Friend Label3 As New Label With {.Location = New Point(420, 12), .AutoSize = True, .ForeColor = Color.White, .Text = "~"}
     Friend DTP_BGTo As New DateTimePicker With {.Location = New Point(440, 8), .Width = 110, .Format = DateTimePickerFormat.Custom}
-    Friend lb_MPType As New Label With {.Location = New Point(6, 50), .AutoSize = True}
+    Friend lb_MPType As New Label With {.Location = New Point(6, 50), .AutoSize = True, .ForeColor = Color.White}
     Friend cb_MP_Type As New ComboBox With {.Location = New Point(150, 46), .Width = 148, .DropDownStyle = ComboBoxStyle.DropDownList}
-    Friend lb_Slot As New Label With {.Location = New Point(306, 50), .AutoSize = True}
+    Friend lb_Slot As New Label With {.Location = New Point(306, 50), .AutoSize = True, .ForeColor = Color.White}
     Friend SlotComboBox1 As New SlotComboBox With {.Location = New Point(400, 46)}
-    Friend lb_Group As New Label With {.Location = New Point(6, 88), .AutoSize = True}
+    Friend lb_Group As New Label With {.Location = New Point(6, 88), .AutoSize = True, .ForeColor = Color.White}
     Friend ChartGroupComboBox1 As New ChartGroupComboBox With {.Location = New Point(150, 84), .Width = 148}
 
     Public Sub New()
