@@ -62,6 +62,8 @@ Public Class MeterPageTests
 
                          Assert.Equal({Msg("Msg_SetClockOK")}, Answering(Sub() Click(frm.btn_SetClock)))
                          Assert.Contains(File.ReadAllLines(meterFile), Function(l) l.StartsWith("Clock=" & DateTime2String_Date(Now)))
+                         Assert.Equal({Msg("Msg_NoDataInMeter")}, Answering(Sub() Click(frm.btn_Download)))
+                         Assert.Equal(0, DB.getDataTable("select * from MResult").Rows.Count)
                      End Sub)
     End Sub
 
@@ -75,6 +77,23 @@ Public Class MeterPageTests
                          Next
                          Assert.Equal(Meter, File.ReadAllText(meterFile))
                          Assert.Equal(0, DB.getDataTable("select * from MResult").Rows.Count)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Download_FromAMeterWithSeveralUsers_TakesTheChosenUsersReadings()
+        WithMainForm(Sub(frm)
+                         File.WriteAllText(meterFile, "ProjectNo=3128" & vbLf & "Link=HID" & vbLf &
+                                           "R=1,2026/12/01 08:00,BP,120,80,60,0,0,0" & vbLf &
+                                           "R=2,2026/12/02 08:00,BP,140,90,70,0,0,0" & vbLf &
+                                           "R=2,2026/12/03 08:00,BP,135,88,72,0,0,0" & vbLf)
+                         Environment.SetEnvironmentVariable("TELDALOR_METER_FILE", meterFile)
+                         frm.UC_Meter1.CB_Meter.SelectedItem = "TD-3128"
+                         Assert.True(frm.UC_Meter1.cb_UserNo.Visible)
+                         frm.UC_Meter1.cb_UserNo.SelectedIndex = 1
+                         Assert.Equal({String.Format(Msg("Msg_DownloadCount"), 2)}, Answering(Sub() Click(frm.btn_Download)))
+                         Assert.Equal(2L, dr_Now_UserProfile("MeterUserNo"))
+                         Assert.Equal({"140/90/70", "135/88/72"}, DB.getDataTable("select * from MResult order by AutoNo").Rows.Cast(Of DataRow).Select(Function(r) r("PValue1") & "/" & r("PValue2") & "/" & r("PValue3")))
                      End Sub)
     End Sub
 
