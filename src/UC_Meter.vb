@@ -240,12 +240,12 @@ Public Class UC_Meter
             cb_comport.ValueMember = "Value"
 
             If iPortNo <> 0 Then
-                cb_comport.SelectedValue = iPortNo.ToString
+                cb_comport.SelectedValue = iPortNo
             Else
                 If dt_port.Rows.Count >= 1 Then
                     ' Rows(0) is the auto-link row inserted above. When the saved port is not
                     ' found, the selection falls back to value 0.
-                    cb_comport.SelectedValue = dt_port.Rows(0)("Value").ToString
+                    cb_comport.SelectedValue = dt_port.Rows(0)("Value")
 
                 End If
             End If

@@ -81,20 +81,35 @@ Public Class MeterPageTests
     End Sub
 
     <Fact>
-    Public Sub Download_FromAMeterWithSeveralUsers_TakesTheChosenUsersReadings()
-        WithMainForm(Sub(frm)
-                         File.WriteAllText(meterFile, "ProjectNo=3128" & vbLf & "Link=HID" & vbLf &
-                                           "R=1,2026/12/01 08:00,BP,120,80,60,0,0,0" & vbLf &
-                                           "R=2,2026/12/02 08:00,BP,140,90,70,0,0,0" & vbLf &
-                                           "R=2,2026/12/03 08:00,BP,135,88,72,0,0,0" & vbLf)
-                         Environment.SetEnvironmentVariable("TELDALOR_METER_FILE", meterFile)
-                         frm.UC_Meter1.CB_Meter.SelectedItem = "TD-3128"
-                         Assert.True(frm.UC_Meter1.cb_UserNo.Visible)
-                         frm.UC_Meter1.cb_UserNo.SelectedIndex = 1
-                         Assert.Equal({String.Format(Msg("Msg_DownloadCount"), 2)}, Answering(Sub() Click(frm.btn_Download)))
-                         Assert.Equal(2L, dr_Now_UserProfile("MeterUserNo"))
-                         Assert.Equal({"140/90/70", "135/88/72"}, DB.getDataTable("select * from MResult order by AutoNo").Rows.Cast(Of DataRow).Select(Function(r) r("PValue1") & "/" & r("PValue2") & "/" & r("PValue3")))
-                     End Sub)
+    Public Sub Download_FromAMeterWithSeveralUsers_TakesTheChosenUsersReadings_AndTheNextStartKeepsUserAndPort()
+        ' Mono lists /dev/ttyS3 as COM3; a plain file there serves when the machine has no such port.
+        Dim madePort As Boolean = Not File.Exists("/dev/ttyS3")
+        If madePort Then File.WriteAllText("/dev/ttyS3", "")
+        Try
+            WithMainForm(Sub(frm)
+                             File.WriteAllText(meterFile, "ProjectNo=3128" & vbLf & "Link=COM3" & vbLf &
+                                               "R=1,2026/12/01 08:00,BP,120,80,60,0,0,0" & vbLf &
+                                               "R=2,2026/12/02 08:00,BP,140,90,70,0,0,0" & vbLf &
+                                               "R=2,2026/12/03 08:00,BP,135,88,72,0,0,0" & vbLf)
+                             Environment.SetEnvironmentVariable("TELDALOR_METER_FILE", meterFile)
+                             frm.UC_Meter1.CB_Meter.SelectedItem = "TD-3128"
+                             Assert.True(frm.UC_Meter1.cb_UserNo.Visible)
+                             Choose(frm.UC_Meter1.cb_UserNo, 2)
+                             frm.UC_Meter1.cb_Conway.SelectedValue = 2
+                             Assert.Equal(0, frm.UC_Meter1.cb_comport.SelectedValue)
+                             frm.UC_Meter1.cb_comport.SelectedValue = 3
+                             Assert.Equal({String.Format(Msg("Msg_DownloadCount"), 2)}, Answering(Sub() Click(frm.btn_Download)))
+                             Assert.Equal(2L, dr_Now_UserProfile("MeterUserNo"))
+                             Assert.Equal({"140/90/70", "135/88/72"}, DB.getDataTable("select * from MResult order by AutoNo").Rows.Cast(Of DataRow).Select(Function(r) r("PValue1") & "/" & r("PValue2") & "/" & r("PValue3")))
+
+                             Using again As New MainForm
+                                 again.Show()
+                                 Assert.Equal({"User 2", "COM3"}, {again.UC_Meter1.cb_UserNo.Text, again.UC_Meter1.cb_comport.Text})
+                             End Using
+                         End Sub)
+        Finally
+            If madePort Then File.Delete("/dev/ttyS3")
+        End Try
     End Sub
 
 End Class
