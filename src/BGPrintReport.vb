@@ -593,6 +593,8 @@ Public Class BGPrintReport
         ' does not stay up while the report is shown.
         Dim frmReportView As New ReportViewForm(rptMain)
         frmReportView.ShowDialog()
+        frmReportView.Dispose()
+        rptMain.Dispose()
 
         PB_OK.Focus()
 

@@ -132,6 +132,7 @@ Public Class BPDataCondition
         ' Runs after binding so the width is measured from the localized names.
         CB_DataRange.DropDownWidth = PublicFunction.getComboboxDropDownWidth(dt1, CB_DataRange, g, CB_DataRange.DisplayMember)
         CB_TimeRange.DropDownWidth = PublicFunction.getComboboxDropDownWidth(dt2, CB_TimeRange, g, CB_TimeRange.DisplayMember)
+        g.Dispose()
     End Sub
 
     Private Sub CB_DataRange_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs)

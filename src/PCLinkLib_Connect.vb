@@ -512,12 +512,15 @@ Public Class PCLinkLib_Connect
                             myMeter = New GenBgmMeter(myRSConn_BT, 1, 50, 500, iretry)
                         End If
                         b = myMeter.Connect
-                    ' This opens the ST HID device even on the serial path, and strPort is not
-                    ' used.
                     Case "4261"
                         'TD-4261
-                        Dim STMyConnection As New ST_HIDConnection(MeterVID_ST, MeterPID_ST)
-                        myMeter = New GenBgmMeter(STMyConnection, 1, 50, 500, iretry)
+                        If bIsCable = Connectby.cable Then
+                            myRSConn = New RS232Connection(strPort, connectBaudRateType)
+                            myMeter = New GenBgmMeter(myRSConn, 1, 50, 500, iretry)
+                        Else
+                            myRSConn_BT = New RS232Connection_forBT(strPort, connectBaudRateType)
+                            myMeter = New GenBgmMeter(myRSConn_BT, 1, 50, 500, iretry)
+                        End If
                         b = myMeter.Connect
 
 
@@ -1061,10 +1064,13 @@ Public Class PCLinkLib_Connect
             If IsMultiDevice Then
                 readAmount_1 = myMeter.GetRecordAmount(CType(1, MeterUserNo))
                 readAmount_2 = myMeter.GetRecordAmount(CType(2, MeterUserNo))
+                ' A user whose memory is empty reports 65535, which counts as no records.
+                If readAmount_1 = &HFFFF Then readAmount_1 = 0
+                If readAmount_2 = &HFFFF Then readAmount_2 = 0
                 iTotalRecord = readAmount_1 + readAmount_2
 
                 ' A total of 0 or 65535 counts as an empty meter, and a negative total as a
-                ' library error. For two users the sum is tested, not each count.
+                ' library error.
                 If iTotalRecord = 0 OrElse iTotalRecord = &HFFFF Then
                     MessageBox.Show(MainForm.Default.rm.GetString("Msg_NoDataInMeter"), MainForm.APP_Title)
                     Return Nothing

@@ -90,6 +90,7 @@ Public Class SlotComboBox
         ' Set the DropDownWidth.
         Dim g As System.Drawing.Graphics = Me.CreateGraphics()
         ComboBox1.DropDownWidth = getComboboxDropDownWidth(dt_uer, ComboBox1, g)
+        g.Dispose()
     End Sub
 
     Public Enum ComboBoxType

@@ -182,12 +182,16 @@ Public Class UC_Meter
             cb_Conway.SelectedValue = 1
 
         End If
+        ' A saved way that the soft setting no longer offers leaves no selection; the first offered
+        ' way is taken instead.
+        If cb_Conway.SelectedIndex = -1 Then cb_Conway.SelectedIndex = 0
         cb_Conway_select_Event()
 
         '--------------
         Dim g As Graphics = Me.CreateGraphics
         cb_Conway.DropDownWidth = getComboboxDropDownWidth(dt_Conway, cb_Conway, g)
         CB_Meter.DropDownWidth = getComboboxDropDownWidth_1(CB_Meter, g)
+        g.Dispose()
 
         Me.PB_MeterPicture.BackgroundImageLayout = ImageLayout.Stretch
 
@@ -320,15 +324,15 @@ Public Class UC_Meter
 
         Dim dr As DataRow = Nothing
         For Each dr1 As DataRow In DT_MeterInfo.Rows
-            If dr1("MeterName").ToString.Equals(CB_Meter.Text) Then
+            If DT_MeterInfo.Rows.IndexOf(dr1) = CB_Meter.SelectedIndex Then
                 dr = dr1
                 Exit For
             End If
         Next
 
         Dim iUserNo As Integer = 0
-        ' CB_Meter.Text must match a MeterName, or dr stays Nothing. With duplicate names the
-        ' first row wins, while getParameter picks AutoNo by index.
+        ' The rows run parallel to the combo items, so the row is found by SelectedIndex, as
+        ' getParameter finds the AutoNo.
         iUserNo = Convert.ToInt16(dr("UserNo").ToString)
 
 
@@ -358,7 +362,7 @@ Public Class UC_Meter
             Me.cb_UserNo.DisplayMember = "Display"
             Me.cb_UserNo.ValueMember = "Value"
 
-            If My.Settings.SUserNo = 0 Then
+            If My.Settings.SUserNo = 0 OrElse My.Settings.SUserNo > iUserNo Then
                 Me.cb_UserNo.SelectedValue = 1
 
             Else
@@ -370,6 +374,7 @@ Public Class UC_Meter
             showUserNo(False)
         End If
 
+        If Me.PB_MeterPicture.Image IsNot Nothing Then Me.PB_MeterPicture.Image.Dispose()
         Try
             Me.PB_MeterPicture.Image = Image.FromFile("image\" & dr("MeterName").ToString & ".jpg")
         Catch ex As Exception
@@ -417,8 +422,8 @@ Public Class UC_Meter
         If cb_Conway.SelectedValue.ToString = 1.ToString Then
             dt.Rows.Add("MeterComPort", "0")
         Else
-            ' This compares the displayed text with the "no port" resource string.
-            If cb_comport.Text.ToString = MainForm.Default.rm.GetString("ComPort_Non") Then
+            ' With no port found the port list is left empty and the "no port" message shows.
+            If cb_comport.Items.Count = 0 Then
                 MessageBox.Show(MainForm.Default.rm.GetString("Msg_ComError"), MainForm.APP_Title)
                 Return Nothing
             Else

@@ -17,6 +17,7 @@ End Namespace
 Namespace CrystalDecisions.CrystalReports.Engine
 
     Public Class ReportDocument
+        Inherits System.ComponentModel.Component
 
         Private m_Data As DataSet
         Private ReadOnly m_Parameters As New CrystalDecisions.Shared.ParameterValues

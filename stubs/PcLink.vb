@@ -355,8 +355,13 @@ Namespace TeldaLor.PcLink.Meter
                 .SubModel = If(MeterFile.GetValue(lines, "SUBMODEL"), String.Empty)}
         End Function
 
+        ''' <summary>
+        ''' The number of the user's records; a user with none reports &HFFFF, the empty-memory
+        ''' marker.
+        ''' </summary>
         Public Function GetRecordAmount(ByVal user As MeterUserNo) As Integer
-            Return MeterFile.RecordLines(ReadMeter(), CInt(user)).Count
+            Dim count As Integer = MeterFile.RecordLines(ReadMeter(), CInt(user)).Count
+            Return If(count = 0, &HFFFF, count)
         End Function
 
         ''' <summary>

@@ -15,12 +15,13 @@ Public Class MeterPageTests
         "R=0,2026/12/05 21:00,TEMP,36.6,22.5,0,0,0,0" & vbLf
 
     ''' <summary>
-    ''' Attaches the meter file and picks the TD-4238 on the meter page, linked by cable.
+    ''' Attaches a meter file (the TD-4238's by default) and picks that meter on the meter page,
+    ''' linked by cable.
     ''' </summary>
-    Private Sub attach(ByVal frm As MainForm)
-        File.WriteAllText(meterFile, Meter)
+    Private Sub attach(ByVal frm As MainForm, Optional ByVal sMeter As String = Meter, Optional ByVal sName As String = "TD-4238")
+        File.WriteAllText(meterFile, sMeter)
         Environment.SetEnvironmentVariable("TELDALOR_METER_FILE", meterFile)
-        frm.UC_Meter1.CB_Meter.SelectedItem = "TD-4238"
+        frm.UC_Meter1.CB_Meter.SelectedItem = sName
     End Sub
 
     <Fact>
@@ -80,36 +81,79 @@ Public Class MeterPageTests
                      End Sub)
     End Sub
 
-    <Fact>
-    Public Sub Download_FromAMeterWithSeveralUsers_TakesTheChosenUsersReadings_AndTheNextStartKeepsUserAndPort()
-        ' Mono lists /dev/ttyS3 as COM3; a plain file there serves when the machine has no such port.
+    ''' <summary>
+    ''' Runs body with the main window started and a serial port COM3: Mono lists /dev/ttyS3 as
+    ''' COM3, and a plain file there serves when the machine has no such port.
+    ''' </summary>
+    Private Sub withCOM3(ByVal body As Action(Of MainForm))
         Dim madePort As Boolean = Not File.Exists("/dev/ttyS3")
         If madePort Then File.WriteAllText("/dev/ttyS3", "")
         Try
-            WithMainForm(Sub(frm)
-                             File.WriteAllText(meterFile, "ProjectNo=3128" & vbLf & "Link=COM3" & vbLf &
-                                               "R=1,2026/12/01 08:00,BP,120,80,60,0,0,0" & vbLf &
-                                               "R=2,2026/12/02 08:00,BP,140,90,70,0,0,0" & vbLf &
-                                               "R=2,2026/12/03 08:00,BP,135,88,72,0,0,0" & vbLf)
-                             Environment.SetEnvironmentVariable("TELDALOR_METER_FILE", meterFile)
-                             frm.UC_Meter1.CB_Meter.SelectedItem = "TD-3128"
-                             Assert.True(frm.UC_Meter1.cb_UserNo.Visible)
-                             Choose(frm.UC_Meter1.cb_UserNo, 2)
-                             frm.UC_Meter1.cb_Conway.SelectedValue = 2
-                             Assert.Equal(0, frm.UC_Meter1.cb_comport.SelectedValue)
-                             frm.UC_Meter1.cb_comport.SelectedValue = 3
-                             Assert.Equal({String.Format(Msg("Msg_DownloadCount"), 2)}, Answering(Sub() Click(frm.btn_Download)))
-                             Assert.Equal(2L, dr_Now_UserProfile("MeterUserNo"))
-                             Assert.Equal({"140/90/70", "135/88/72"}, DB.getDataTable("select * from MResult order by AutoNo").Rows.Cast(Of DataRow).Select(Function(r) r("PValue1") & "/" & r("PValue2") & "/" & r("PValue3")))
-
-                             Using again As New MainForm
-                                 again.Show()
-                                 Assert.Equal({"User 2", "COM3"}, {again.UC_Meter1.cb_UserNo.Text, again.UC_Meter1.cb_comport.Text})
-                             End Using
-                         End Sub)
+            WithMainForm(body)
         Finally
             If madePort Then File.Delete("/dev/ttyS3")
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub Download_FromAMeterWithSeveralUsers_TakesTheChosenUsersReadings_AndTheNextStartKeepsUserAndPort()
+        withCOM3(Sub(frm)
+                     attach(frm, "ProjectNo=3128" & vbLf & "Link=COM3" & vbLf &
+                                 "R=1,2026/12/01 08:00,BP,120,80,60,0,0,0" & vbLf &
+                                 "R=2,2026/12/02 08:00,BP,140,90,70,0,0,0" & vbLf &
+                                 "R=2,2026/12/03 08:00,BP,135,88,72,0,0,0" & vbLf, "TD-3128")
+                     Assert.True(frm.UC_Meter1.cb_UserNo.Visible)
+                     Choose(frm.UC_Meter1.cb_UserNo, 2)
+                     frm.UC_Meter1.cb_Conway.SelectedValue = 2
+                     Assert.Equal(0, frm.UC_Meter1.cb_comport.SelectedValue)
+                     frm.UC_Meter1.cb_comport.SelectedValue = 3
+                     Assert.Equal({String.Format(Msg("Msg_DownloadCount"), 2)}, Answering(Sub() Click(frm.btn_Download)))
+                     Assert.Equal(2L, dr_Now_UserProfile("MeterUserNo"))
+                     Assert.Equal({"140/90/70", "135/88/72"}, DB.getDataTable("select * from MResult order by AutoNo").Rows.Cast(Of DataRow).Select(Function(r) r("PValue1") & "/" & r("PValue2") & "/" & r("PValue3")))
+
+                     Using again As New MainForm
+                         again.Show()
+                         Assert.Equal({"User 2", "COM3"}, {again.UC_Meter1.cb_UserNo.Text, again.UC_Meter1.cb_comport.Text})
+                     End Using
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Download_FromATD4261OnASerialPort_TakesItsReadings()
+        withCOM3(Sub(frm)
+                     attach(frm, "ProjectNo=4261" & vbLf & "Link=COM3" & vbLf & "R=0,2026/12/01 08:00,BG,120,0,0,1,1,0" & vbLf, "TD-4261")
+                     Assert.Equal({String.Format(Msg("Msg_DownloadCount"), 1)}, Answering(Sub() Click(frm.btn_Download)))
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Download_FromATwoUserTD3261WithOneUserEmpty_TakesTheOtherUsersReadingsAlone()
+        WithMainForm(Sub(frm)
+                         attach(frm, "ProjectNo=3261" & vbLf & "SubModel=E" & vbLf & "Link=HID" & vbLf &
+                                     "R=2,2026/12/02 08:00,BP,140,90,70,0,0,0" & vbLf &
+                                     "R=2,2026/12/03 08:00,BP,135,88,72,0,0,0" & vbLf, "TD-3261")
+                         Assert.Equal({String.Format(Msg("Msg_DownloadCount"), 2)}, Answering(Sub() Click(frm.btn_Download)))
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SavedChoicesTheMeterPageNoLongerOffers_FallBackToTheFirstOffered()
+        WithMainForm(Sub(frm)
+                         My.Settings.SUserNo = 3
+                         Try
+                             frm.UC_Meter1.CB_Meter.SelectedItem = "TD-3128"
+                             Assert.Equal(1, frm.UC_Meter1.cb_UserNo.SelectedValue)
+                         Finally
+                             My.Settings.SUserNo = 0
+                         End Try
+
+                         ' The profile keeps the cable; the soft setting now offers wireless only.
+                         DB.ExecuteNonQuery("update SoftSetting set ConWayShow = 2")
+                         Using again As New MainForm
+                             again.Show()
+                             Assert.Equal(2, again.UC_Meter1.cb_Conway.SelectedValue)
+                         End Using
+                     End Sub)
     End Sub
 
 End Class

@@ -7,7 +7,7 @@ Public Class StartTests
                          Assert.Same(frm, MainForm.Default)
                          Assert.Equal("User", dr_Now_UserProfile("UserName"))
                          Assert.Equal(111L, dt_SoftSetting.Rows(0)("DBVersion"))
-                         Assert.Equal(18, dt_AllMeter.Rows.Count)
+                         Assert.Equal(19, dt_AllMeter.Rows.Count)
                          Assert.IsType(Of UC_Meter)(frm.tp_Meter.Controls.OfType(Of UC_Meter).Single)
                          Assert.IsType(Of BGChartScatter)(frm.tp_Chart.Controls(0))
                          Assert.IsType(Of BGPrintReport)(frm.tp_Report.Controls(0))

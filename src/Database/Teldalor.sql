@@ -84,4 +84,5 @@ INSERT INTO Meter (MeterName, MeterID, UserNo, SpecGlucoseLow, SpecGlucoseHigh) 
     ('TD-3128', 'TD3128', 2, NULL, NULL),
     ('TD-3022', 'TD3022', 2, NULL, NULL),
     ('TD-3018', 'TD3018', 2, NULL, NULL),
-    ('TD-3026', 'TD3026', 2, NULL, NULL);
+    ('TD-3026', 'TD3026', 2, NULL, NULL),
+    ('TD-3261', 'TD3261', 2, NULL, NULL);
