@@ -53,7 +53,7 @@ Public Class BGChartScatter
 
         Dim Date_From As Date = BgDataCondition1.DTP_BGFrom.Value.Date
         Dim Date_To As Date = BgDataCondition1.DTP_BGTo.Value.Date
-        Dim ChartType As Integer = Convert.ToInt32(BgDataCondition1.SlotComboBox1.ComboBox1.SelectedValue)
+        Dim iSlot As Integer = Convert.ToInt32(BgDataCondition1.SlotComboBox1.ComboBox1.SelectedValue)
 
         Dim strSQL As String
         ' Filter values are joined into the SQL text. UserNo limits the rows to the current
@@ -143,7 +143,7 @@ Public Class BGChartScatter
         ' A single slot gives one legend entry. With all slots it is one less than the slot item
         ' count, matching the loops above that skip the 99 row.
         Dim iLegend As Integer = 1
-        If ChartType = 99 Then
+        If iSlot = 99 Then
             iLegend = BgDataCondition1.SlotComboBox1.ComboBox1.Items.Count - 1
         End If
         Legend_Convert(iLegend, dLowLimit, dHiLimit)
@@ -155,7 +155,7 @@ Public Class BGChartScatter
                 LT.Location() = New System.Drawing.Point(3, 3)
 
                 LT.Para1DataList = ststc.retList
-                Dim s As List(Of Series_infomation_Linear) = getSeries_infomation_Linear(ChartType, BgDataCondition1.SlotComboBox1.ComboBox1)
+                Dim s As List(Of Series_infomation_Linear) = getSeries_infomation_Linear(iSlot, BgDataCondition1.SlotComboBox1.ComboBox1)
                 LT.setSeries(s)
 
                 ' Only the trend-over-dates chart gets the largest count of readings on one day.
@@ -220,7 +220,7 @@ Public Class BGChartScatter
                 LTBT.Location() = New System.Drawing.Point(3, 3)
 
                 LTBT.Para1DataList = ststc.retList
-                Dim s As List(Of Series_infomation_Time) = getSeries_infomation_Time(ChartType, BgDataCondition1.SlotComboBox1.ComboBox1)
+                Dim s As List(Of Series_infomation_Time) = getSeries_infomation_Time(iSlot, BgDataCondition1.SlotComboBox1.ComboBox1)
                 LTBT.setSeries(s)
 
                 LTBT.setHiLoName(New String() {MainForm.Default.rm.GetString("Meter_display_low"), MainForm.Default.rm.GetString("Meter_display_Hi")})
@@ -291,7 +291,7 @@ Public Class BGChartScatter
                 LTBW.Location() = New System.Drawing.Point(3, 3)
 
                 LTBW.Para1DataList = ststc.retList
-                Dim s As List(Of Series_infomation_Week) = getSeries_infomation_Week(ChartType, BgDataCondition1.SlotComboBox1.ComboBox1)
+                Dim s As List(Of Series_infomation_Week) = getSeries_infomation_Week(iSlot, BgDataCondition1.SlotComboBox1.ComboBox1)
                 LTBW.setSeries(s)
 
                 LTBW.setHiLoName(New String() {MainForm.Default.rm.GetString("Meter_display_low"), MainForm.Default.rm.GetString("Meter_display_Hi")})

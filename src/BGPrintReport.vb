@@ -46,8 +46,8 @@ Public Class BGPrintReport
             begin_Date = BgDataCondition1.DTP_BGFrom.Value.Date
             end_Date = BgDataCondition1.DTP_BGTo.Value.Date
 
-            Dim held As Integer 'slot
-            held = Convert.ToInt32(BgDataCondition1.SlotComboBox1.ComboBox1.SelectedValue)
+            Dim iSlot As Integer
+            iSlot = Convert.ToInt32(BgDataCondition1.SlotComboBox1.ComboBox1.SelectedValue)
 
             Dim search As String =
                 "" + " where UserNo = " + _
@@ -156,7 +156,7 @@ Public Class BGPrintReport
             Dim iSeriesCount As Integer = 1
             ' With all slots selected, there is one series per slot entry, less the 99 entry
             ' itself. For example, 5 entries give 4 series.
-            If held = 99 Then iSeriesCount = BgDataCondition1.SlotComboBox1.ComboBox1.Items.Count - 1
+            If iSlot = 99 Then iSeriesCount = BgDataCondition1.SlotComboBox1.ComboBox1.Items.Count - 1
             Legend_Convert(iSeriesCount, iLegendMinCount, iLegendMaxCount)
 
             Select Case BgDataCondition1.ChartGroupComboBox1.ComboBox1.SelectedIndex
@@ -168,7 +168,7 @@ Public Class BGPrintReport
 
                     LT.Para1DataList = st_Data.retList
 
-                    Dim sScript As List(Of Series_infomation_Linear) = getSeries_infomation_Linear(held, BgDataCondition1.SlotComboBox1.ComboBox1)
+                    Dim sScript As List(Of Series_infomation_Linear) = getSeries_infomation_Linear(iSlot, BgDataCondition1.SlotComboBox1.ComboBox1)
                     LT.setSeries(sScript)
 
                     ' Only the line chart takes the per-day record count and an explicit date
@@ -231,7 +231,7 @@ Public Class BGPrintReport
                     LT.Location = New System.Drawing.Point(3, 3)
 
                     LT.Para1DataList = st_Data.retList
-                    Dim sScript As List(Of Series_infomation_Time) = getSeries_infomation_Time(held, BgDataCondition1.SlotComboBox1.ComboBox1)
+                    Dim sScript As List(Of Series_infomation_Time) = getSeries_infomation_Time(iSlot, BgDataCondition1.SlotComboBox1.ComboBox1)
                     LT.setSeries(sScript)
 
                     Dim HiLoName() As String = {MainForm.Default.rm.GetString("Meter_display_low"), MainForm.Default.rm.GetString("Meter_display_Hi")}
@@ -300,7 +300,7 @@ Public Class BGPrintReport
 
                     LT.Location = New System.Drawing.Point(3, 3)
                     LT.Para1DataList = st_Data.retList
-                    Dim sScript As List(Of Series_infomation_Week) = getSeries_infomation_Week(held, BgDataCondition1.SlotComboBox1.ComboBox1)
+                    Dim sScript As List(Of Series_infomation_Week) = getSeries_infomation_Week(iSlot, BgDataCondition1.SlotComboBox1.ComboBox1)
                     LT.setSeries(sScript)
                     Dim HiLoName() As String = {MainForm.Default.rm.GetString("Meter_display_low"), MainForm.Default.rm.GetString("Meter_display_Hi")}
                     LT.setHiLoName(HiLoName)
@@ -497,11 +497,11 @@ Public Class BGPrintReport
             rptMain.SetParameterValue("Weight", String.Format("{0:F1}", chFormValue_Weight(Convert.ToSingle(dr_Now_UserProfile("Weight")))) + " " + MainForm.Default.rm.GetString("WeightUnit_pound"))
         End If
         ' The numeric targets go to MPreportValue for the statistics. The report parameters
-        ' receive the values exactly as getUserProfil_TargerRange returns them.
-        Dim fUTarget As Double = Convert.ToDouble(getUserProfil_TargerRange(Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue), True))
-        Dim fLTarget As Double = Convert.ToDouble(getUserProfil_TargerRange(Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue), False))
-        rptMain.SetParameterValue("UTraget", getUserProfil_TargerRange(Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue), True))
-        rptMain.SetParameterValue("LTraget", getUserProfil_TargerRange(Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue), False))
+        ' receive the values exactly as getUserProfile_TargetRange returns them.
+        Dim fUTarget As Double = Convert.ToDouble(getUserProfile_TargetRange(Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue), True))
+        Dim fLTarget As Double = Convert.ToDouble(getUserProfile_TargetRange(Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue), False))
+        rptMain.SetParameterValue("UTraget", getUserProfile_TargetRange(Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue), True))
+        rptMain.SetParameterValue("LTraget", getUserProfile_TargetRange(Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue), False))
         rptMain.SetParameterValue("BG_Unit", getUserSetting_Unit_Name(Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue)))
 
         Dim MPCount As Integer

@@ -67,8 +67,8 @@ Public Class MainForm
         BPDataCondition1.addComboBoxData()
     End Sub
 
-    Private Sub UC_Meter1_rtEvent_MeterID(ByVal tmp As String, ByVal bMulti As Boolean, ByVal Meter_AutoNo As String) Handles UC_Meter1.rtEvent_MeterID
-        sMeterID = tmp
+    Private Sub UC_Meter1_rtEvent_MeterID(ByVal MeterID As String, ByVal bMulti As Boolean, ByVal Meter_AutoNo As String) Handles UC_Meter1.rtEvent_MeterID
+        sMeterID = MeterID
         bMultiUser = bMulti
         sMeterAutoNo = Meter_AutoNo
     End Sub

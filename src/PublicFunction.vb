@@ -284,7 +284,7 @@ Public Module PublicFunction
     ''' <summary>
     ''' The user's upper or lower target of a type, in the user's unit; "0" for a type without one.
     ''' </summary>
-    Public Function getUserProfil_TargerRange(ByVal MPType As Integer, ByVal bUpper As Boolean) As String
+    Public Function getUserProfile_TargetRange(ByVal MPType As Integer, ByVal bUpper As Boolean) As String
         Dim sColumn As String
         Select Case MPType
             Case UseMPType.Glucose, UseMPType.All : sColumn = "BG"
@@ -299,8 +299,8 @@ Public Module PublicFunction
     End Function
 
     Public Sub getTarget(ByRef dLow As Single, ByRef dHi As Single, ByVal MPType As Integer)
-        dLow = Single.Parse(getUserProfil_TargerRange(MPType, False), CultureInfo.InvariantCulture)
-        dHi = Single.Parse(getUserProfil_TargerRange(MPType, True), CultureInfo.InvariantCulture)
+        dLow = Single.Parse(getUserProfile_TargetRange(MPType, False), CultureInfo.InvariantCulture)
+        dHi = Single.Parse(getUserProfile_TargetRange(MPType, True), CultureInfo.InvariantCulture)
     End Sub
 #End Region
 
@@ -380,10 +380,10 @@ Public Module PublicFunction
     ''' <summary>
     ''' One series for the chosen slot, or one for each listed slot when the choice is All (99).
     ''' </summary>
-    Private Function getSeries(Of T)(ByVal ChartType As Integer, ByVal cb As ComboBox, ByVal create As Func(Of Integer, String, T)) As List(Of T)
+    Private Function getSeries(Of T)(ByVal iSlot As Integer, ByVal cb As ComboBox, ByVal create As Func(Of Integer, String, T)) As List(Of T)
         Dim list As New List(Of T)
-        If ChartType <> MeterSlotType.All Then
-            list.Add(create(ChartType, MeterSlotType2Lang(ChartType)))
+        If iSlot <> MeterSlotType.All Then
+            list.Add(create(iSlot, MeterSlotType2Lang(iSlot)))
         Else
             For Each drv As DataRowView In cb.Items
                 If Convert.ToInt32(drv.Row(1)) <> MeterSlotType.All Then list.Add(create(Convert.ToInt32(drv.Row(1)), drv.Row(0).ToString))
@@ -392,16 +392,16 @@ Public Module PublicFunction
         Return list
     End Function
 
-    Public Function getSeries_infomation_Linear(ByVal ChartType As Integer, ByVal cb As ComboBox) As List(Of Series_infomation_Linear)
-        Return getSeries(ChartType, cb, Function(slot, name) New Series_infomation_Linear(slot, name))
+    Public Function getSeries_infomation_Linear(ByVal iSlot As Integer, ByVal cb As ComboBox) As List(Of Series_infomation_Linear)
+        Return getSeries(iSlot, cb, Function(slot, name) New Series_infomation_Linear(slot, name))
     End Function
 
-    Public Function getSeries_infomation_Time(ByVal ChartType As Integer, ByVal cb As ComboBox) As List(Of Series_infomation_Time)
-        Return getSeries(ChartType, cb, Function(slot, name) New Series_infomation_Time(slot, name))
+    Public Function getSeries_infomation_Time(ByVal iSlot As Integer, ByVal cb As ComboBox) As List(Of Series_infomation_Time)
+        Return getSeries(iSlot, cb, Function(slot, name) New Series_infomation_Time(slot, name))
     End Function
 
-    Public Function getSeries_infomation_Week(ByVal ChartType As Integer, ByVal cb As ComboBox) As List(Of Series_infomation_Week)
-        Return getSeries(ChartType, cb, Function(slot, name) New Series_infomation_Week(slot, name))
+    Public Function getSeries_infomation_Week(ByVal iSlot As Integer, ByVal cb As ComboBox) As List(Of Series_infomation_Week)
+        Return getSeries(iSlot, cb, Function(slot, name) New Series_infomation_Week(slot, name))
     End Function
 #End Region
 
@@ -447,7 +447,7 @@ Public Module PublicFunction
         Return dropDownWidth(texts, cb, g)
     End Function
 
-    Public Function getComboboxDropDownWidth_1(ByVal cb As ComboBox, ByVal g As Graphics) As Integer
+    Public Function getComboboxDropDownWidth(ByVal cb As ComboBox, ByVal g As Graphics) As Integer
         Dim texts As New List(Of String)
         For Each o As Object In cb.Items
             texts.Add(cb.GetItemText(o))

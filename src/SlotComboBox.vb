@@ -32,9 +32,9 @@ Public Class SlotComboBox
         ComboBox1.Items.Clear()
 
         '類別表格
-        Dim dt_uer As New DataTable
-        dt_uer.Columns.Add("Display", GetType(String))
-        dt_uer.Columns.Add("value", GetType(Integer))
+        Dim dt_Slot As New DataTable
+        dt_Slot.Columns.Add("Display", GetType(String))
+        dt_Slot.Columns.Add("value", GetType(Integer))
 
         ' From DBVersion 111, enabled slots come from the SlotTypeShow bitmask; older databases
         ' always get Gen, AC and PC.
@@ -53,15 +53,15 @@ Public Class SlotComboBox
                 If CurBit = "1" Then
                     Select Case i
                         Case MeterSlotType.Gen
-                            dt_uer.Rows.Add(MeterSlotType2Lang(MeterSlotType.Gen), MeterSlotType.Gen)
+                            dt_Slot.Rows.Add(MeterSlotType2Lang(MeterSlotType.Gen), MeterSlotType.Gen)
                         Case MeterSlotType.AC
-                            dt_uer.Rows.Add(MeterSlotType2Lang(MeterSlotType.AC), MeterSlotType.AC)
+                            dt_Slot.Rows.Add(MeterSlotType2Lang(MeterSlotType.AC), MeterSlotType.AC)
                         Case MeterSlotType.PC
-                            dt_uer.Rows.Add(MeterSlotType2Lang(MeterSlotType.PC), MeterSlotType.PC)
+                            dt_Slot.Rows.Add(MeterSlotType2Lang(MeterSlotType.PC), MeterSlotType.PC)
                         Case MeterSlotType.Exercise
-                            dt_uer.Rows.Add(MeterSlotType2Lang(MeterSlotType.Exercise), MeterSlotType.Exercise)
+                            dt_Slot.Rows.Add(MeterSlotType2Lang(MeterSlotType.Exercise), MeterSlotType.Exercise)
                         Case MeterSlotType.BedTime
-                            dt_uer.Rows.Add(MeterSlotType2Lang(MeterSlotType.BedTime), MeterSlotType.BedTime)
+                            dt_Slot.Rows.Add(MeterSlotType2Lang(MeterSlotType.BedTime), MeterSlotType.BedTime)
                     End Select
                 End If
 
@@ -69,18 +69,18 @@ Public Class SlotComboBox
                 i = i + 1 'To next slot
             End While
         Else
-            dt_uer.Rows.Add(MeterSlotType2Lang(MeterSlotType.Gen), MeterSlotType.Gen)
-            dt_uer.Rows.Add(MeterSlotType2Lang(MeterSlotType.AC), MeterSlotType.AC)
-            dt_uer.Rows.Add(MeterSlotType2Lang(MeterSlotType.PC), MeterSlotType.PC)
+            dt_Slot.Rows.Add(MeterSlotType2Lang(MeterSlotType.Gen), MeterSlotType.Gen)
+            dt_Slot.Rows.Add(MeterSlotType2Lang(MeterSlotType.AC), MeterSlotType.AC)
+            dt_Slot.Rows.Add(MeterSlotType2Lang(MeterSlotType.PC), MeterSlotType.PC)
 
         End If
 
         If CBType = ComboBoxType.Query Then
             ' Only Query lists get the All entry, placed last.
-            dt_uer.Rows.Add(MeterSlotType2Lang(MeterSlotType.All), MeterSlotType.All)
+            dt_Slot.Rows.Add(MeterSlotType2Lang(MeterSlotType.All), MeterSlotType.All)
         End If
 
-        ComboBox1.DataSource = dt_uer
+        ComboBox1.DataSource = dt_Slot
         ComboBox1.DisplayMember = "Display"
         ComboBox1.ValueMember = "value"
 
@@ -89,7 +89,7 @@ Public Class SlotComboBox
 
         ' Set the DropDownWidth.
         Dim g As System.Drawing.Graphics = Me.CreateGraphics()
-        ComboBox1.DropDownWidth = getComboboxDropDownWidth(dt_uer, ComboBox1, g)
+        ComboBox1.DropDownWidth = getComboboxDropDownWidth(dt_Slot, ComboBox1, g)
         g.Dispose()
     End Sub
 

@@ -7,14 +7,14 @@ Public Class UC_Meter
     'soft setting - show multi user or not
     Private bMultiUser As Boolean
     '----------------------------------
-    Friend Delegate Sub returnEvent(ByVal tmp As String, ByVal bMultiUser As Boolean, ByVal Meter_AutoNo As String)
+    Friend Delegate Sub returnMeterIDEvent(ByVal MeterID As String, ByVal bMultiUser As Boolean, ByVal Meter_AutoNo As String)
     ''' <summary>
     ''' bIsCable is True for a wired link. iCOM is the port number, 0 for cable or auto-link, and -1
     ''' when no port exists.
     ''' </summary>
-    Friend Delegate Sub returnEvent2(ByVal bIsCable As Boolean, ByVal iCOM As Integer)
-    Friend Event rtEvent_MeterID As returnEvent
-    Friend Event rtEvent_CONNECT As returnEvent2
+    Friend Delegate Sub returnConnectEvent(ByVal bIsCable As Boolean, ByVal iCOM As Integer)
+    Friend Event rtEvent_MeterID As returnMeterIDEvent
+    Friend Event rtEvent_CONNECT As returnConnectEvent
     Public Sub New(ByVal bShowPicture As Boolean, ByVal textColor As System.Drawing.Color, ByVal MODE As UC_Step12.setMode)
         ' Setup用，不需秀照片(只有METER純文字)
         ' Download用，需要秀照片
@@ -93,9 +93,9 @@ Public Class UC_Meter
     End Sub
     Private Sub UC_Meter_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         UI_setup(ShowPicture)
-        UC_Meter_Load_1()
+        loadLists()
     End Sub
-    Friend Sub UC_Meter_Load_1()
+    Friend Sub loadLists()
         ' The flag stays set while the lists are rebound. Binding cb_Conway raises
         ' SelectedIndexChanged before the values are in place, so the handler must skip those
         ' calls until it is cleared below.
@@ -176,7 +176,7 @@ Public Class UC_Meter
         If dr_Now_UserProfile("ConWay").ToString = 2.ToString Then
             cb_Conway.SelectedValue = 2
             'load com port
-            LoadBlustoothComPoer(Convert.ToInt32(dr_Now_UserProfile("MeterComPort")))
+            LoadBluetoothComPort(Convert.ToInt32(dr_Now_UserProfile("MeterComPort")))
         Else
             ' cable
             cb_Conway.SelectedValue = 1
@@ -190,7 +190,7 @@ Public Class UC_Meter
         '--------------
         Dim g As Graphics = Me.CreateGraphics
         cb_Conway.DropDownWidth = getComboboxDropDownWidth(dt_Conway, cb_Conway, g)
-        CB_Meter.DropDownWidth = getComboboxDropDownWidth_1(CB_Meter, g)
+        CB_Meter.DropDownWidth = getComboboxDropDownWidth(CB_Meter, g)
         g.Dispose()
 
         Me.PB_MeterPicture.BackgroundImageLayout = ImageLayout.Stretch
@@ -202,7 +202,7 @@ Public Class UC_Meter
 
     End Sub
     'bluetooth
-    Private Function LoadBlustoothComPoer(ByVal i As Integer) As Boolean
+    Private Function LoadBluetoothComPort(ByVal i As Integer) As Boolean
 
         cb_comport.DataSource = Nothing
         cb_comport.Items.Clear()
@@ -286,7 +286,7 @@ Public Class UC_Meter
 
         If cb_Conway.SelectedValue.ToString = 2.ToString Then
             'set blustooth bound style
-            Dim bIsSet As Boolean = LoadBlustoothComPoer(Convert.ToInt32(dr_Now_UserProfile("MeterComPort")))
+            Dim bIsSet As Boolean = LoadBluetoothComPort(Convert.ToInt32(dr_Now_UserProfile("MeterComPort")))
             'MeterComPort : AutoNo of dbo_Com
             If cb_comport.SelectedValue IsNot Nothing Then
                 RaiseEvent rtEvent_CONNECT(False, Integer.Parse(Me.cb_comport.SelectedValue.ToString))

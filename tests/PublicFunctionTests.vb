@@ -31,7 +31,7 @@ Public Class PublicFunctionTests
                          My.Settings.CHOLUnit = CHOLUnit.mmol_L
                          Try
                              Assert.Equal("2", MP_Value("1", DB_MP_Convert2_DLL(UseMPType.CHOL).ToString, "77.34", DB_PParas_Type_Enum.BG))
-                             Assert.Equal("5.2", getUserProfil_TargerRange(UseMPType.CHOL, True))
+                             Assert.Equal("5.2", getUserProfile_TargetRange(UseMPType.CHOL, True))
                              Assert.Equal("mmol/L", getUserSetting_Unit_Name(UseMPType.CHOL))
                              Assert.Equal("42", MP_Value("1", "7", "42", DB_PParas_Type_Enum.BG))
                          Finally
