@@ -38,9 +38,9 @@ Public Class BGChartScatter
         ' range leaves the panel empty.
         panel1.Controls.Clear()
 
-        ' A date-range value of 99 skips this check and the MDate filter. The chart dates then
+        ' The All date range skips this check and the MDate filter. The chart dates then
         ' come from the query result.
-        If Convert.ToInt16(BgDataCondition1.CB_Date_Range.SelectedValue) <> 99 Then
+        If Convert.ToInt16(BgDataCondition1.CB_Date_Range.SelectedValue) <> DateRange.All Then
             If Not checkTimeRange(BgDataCondition1.DTP_BGFrom.Value.Date, BgDataCondition1.DTP_BGTo.Value.Date) Then
                 MessageBox.Show(MainForm.Default.rm.GetString("DateRangeWrong"), MainForm.APP_Title)
                 bIsShowMessageBox = True
@@ -59,18 +59,18 @@ Public Class BGChartScatter
         ' Filter values are joined into the SQL text. UserNo limits the rows to the current
         ' profile.
         strSQL = " where UserNo = " & dr_Now_UserProfile("UserNo").ToString & _
-                    " and (PParasType = 3 or PParasType = " & 0 & ")"
+                    " and (PParasType = 3 or PParasType = " & DB_PParas_Type_Enum.BG & ")"
 
-        ' A test type of 99 builds an OR list of every other entry in the type list. Column 1 of
-        ' each row holds its value, and the 99 row is skipped.
-        If Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue) <> 99 Then
+        ' The All test type builds an OR list of every other entry in the type list. Column 1 of
+        ' each row holds its value, and the All row is skipped.
+        If Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue) <> UseMPType.All Then
             strSQL &= " and PParasSubType = " & DB_MP_Convert2_DLL(Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue))
         Else
             strSQL &= " and ("
             For i As Integer = 0 To BgDataCondition1.cb_MP_Type.Items.Count - 1
                 Dim rowView As System.Data.DataRowView = BgDataCondition1.cb_MP_Type.Items(i)
                 Dim row As System.Data.DataRow = rowView.Row
-                If row.ItemArray(1).ToString <> "99" Then
+                If row.ItemArray(1).ToString <> CStr(UseMPType.All) Then
                     If i <> 0 Then strSQL &= " or "
                     strSQL &= "PParasSubType = " & DB_MP_Convert2_DLL(Convert.ToInt16(row.ItemArray(1).ToString))
                 End If
@@ -78,29 +78,29 @@ Public Class BGChartScatter
             strSQL &= ") "
         End If
 
-        If Convert.ToInt16(BgDataCondition1.CB_Date_Range.SelectedValue) <> 99 Then
+        If Convert.ToInt16(BgDataCondition1.CB_Date_Range.SelectedValue) <> DateRange.All Then
             ' Both bounds are inclusive and compare date strings only, without times.
             strSQL &= " and MDate >= '" & DateTime2String_Date(Date_From) & _
                     "' and MDate <= '" & DateTime2String_Date(Date_To) & "'"
         End If
 
-        ' Same pattern as the test type: 99 expands into an OR of every other slot value.
-        If Convert.ToInt32(BgDataCondition1.SlotComboBox1.ComboBox1.SelectedValue) <> 99 Then
+        ' Same pattern as the test type: All expands into an OR of every other slot value.
+        If Convert.ToInt32(BgDataCondition1.SlotComboBox1.ComboBox1.SelectedValue) <> MeterSlotType.All Then
             strSQL &= " and PMeterSlotType = " & Convert.ToInt32(BgDataCondition1.SlotComboBox1.ComboBox1.SelectedValue)
         Else
             strSQL &= " and ("
             For i As Integer = 0 To BgDataCondition1.SlotComboBox1.ComboBox1.Items.Count - 1
                 Dim rowView As System.Data.DataRowView = BgDataCondition1.SlotComboBox1.ComboBox1.Items(i)
                 Dim row As System.Data.DataRow = rowView.Row
-                If row.ItemArray(1).ToString <> "99" Then
+                If row.ItemArray(1).ToString <> CStr(MeterSlotType.All) Then
                     If i <> 0 Then strSQL &= " or "
                     strSQL &= "PMeterSlotType = " & row.ItemArray(1).ToString
                 End If
             Next
             strSQL &= ") "
         End If
-        ' Slot 3 is always excluded, even when it is the slot chosen.
-        strSQL &= " and PMeterSlotType != " & 3
+        ' The Highs_and_Lows slot is always excluded, even when it is the slot chosen.
+        strSQL &= " and PMeterSlotType != " & DB_MPMeterSlotType_Enum.Highs_and_Lows
 
         ' The date fallback below depends on this order. The first row is the earliest date and
         ' the last row is the latest.
@@ -111,7 +111,7 @@ Public Class BGChartScatter
         ' With no date limit, the range spans the oldest to the newest reading found. With no
         ' rows, it falls back to one month up to now, e.g. 15 March gives 15 February to 15 March.
         ' Date.Now keeps the time of day, unlike the .Date values above.
-        If Convert.ToInt16(BgDataCondition1.CB_Date_Range.SelectedValue) = 99 Then
+        If Convert.ToInt16(BgDataCondition1.CB_Date_Range.SelectedValue) = DateRange.All Then
             If dt.Rows.Count > 0 Then
                 Date_From = string2DateTime_Date(dt.Rows(0).Item("Mdate").ToString)
                 Date_To = string2DateTime_Date(dt.Rows(dt.Rows.Count - 1).Item("Mdate").ToString)
@@ -129,7 +129,7 @@ Public Class BGChartScatter
         ' Cleared again right before a new chart is added, so the panel holds only one chart.
         panel1.Controls.Clear()
 
-        Dim sPara1Type As String = getParasTypeName2(0, Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue))
+        Dim sPara1Type As String = getParasTypeName2(DB_PParas_Type_Enum.BG, Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue))
         ' Both start at 0 and are passed to getTarget. Whatever they hold afterwards becomes the
         ' target range for all three chart types.
         Dim dLow1, dHi1 As Single
@@ -141,9 +141,9 @@ Public Class BGChartScatter
         dLowLimit = 0
         dHiLimit = 0
         ' A single slot gives one legend entry. With all slots it is one less than the slot item
-        ' count, matching the loops above that skip the 99 row.
+        ' count, matching the loops above that skip the All row.
         Dim iLegend As Integer = 1
-        If iSlot = 99 Then
+        If iSlot = MeterSlotType.All Then
             iLegend = BgDataCondition1.SlotComboBox1.ComboBox1.Items.Count - 1
         End If
         Legend_Convert(iLegend, dLowLimit, dHiLimit)

@@ -54,7 +54,7 @@ Public Class BGPrintReport
                 dr_Now_UserProfile("UserNo").ToString + " and (PParasType = 3 or PParasType = " + CStr(DB_PParas_Type_Enum.BG) + ")"
 
             ' A single type filters on its converted subtype. "All" expands into one term for each
-            ' listed type, leaving out the 99 entry.
+            ' listed type, leaving out the All entry.
             If Convert.ToInt16(BgDataCondition1.cb_MP_Type.SelectedValue) _
                 <> DB_PParas_Type_Enum.ALL Then
                 search += " and PParasSubType = " _
@@ -64,9 +64,9 @@ Public Class BGPrintReport
                 For i As Integer = 0 To BgDataCondition1.cb_MP_Type.Items.Count - 1
                     With BgDataCondition1.cb_MP_Type
                         Dim drv As System.Data.DataRowView = .Items(i)
-                        If drv.Row.ItemArray(1).ToString() <> CStr(99) Then
+                        If drv.Row.ItemArray(1).ToString() <> CStr(UseMPType.All) Then
                             ' The " or " separator depends on the index, not on whether a term was
-                            ' already written. The 99 entry must therefore not be at index 0, or
+                            ' already written. The All entry must therefore not be at index 0, or
                             ' the group would begin with " or ". The same rule applies to the slot
                             ' list below.
                             If i <> 0 Then search += " or "
@@ -78,15 +78,15 @@ Public Class BGPrintReport
                 search += ") "
             End If
 
-            ' 99 in the date range list means no date limit. Otherwise both ends are inclusive,
+            ' All in the date range list means no date limit. Otherwise both ends are inclusive,
             ' and only whole dates are compared.
-            If Convert.ToInt16(BgDataCondition1.CB_Date_Range.SelectedValue) <> 99 Then
+            If Convert.ToInt16(BgDataCondition1.CB_Date_Range.SelectedValue) <> DateRange.All Then
                 search += " and MDate >= '" + DateTime2String_Date(begin_Date) + "' and MDate <= '" + DateTime2String_Date(end_Date) + "'"
             End If
 
-            ' A single slot filters on its value. 99 expands into one term for each listed slot,
-            ' leaving out the 99 entry.
-            If Convert.ToInt32(BgDataCondition1.SlotComboBox1.ComboBox1.SelectedValue) <> 99 Then
+            ' A single slot filters on its value. All expands into one term for each listed slot,
+            ' leaving out the All entry.
+            If Convert.ToInt32(BgDataCondition1.SlotComboBox1.ComboBox1.SelectedValue) <> MeterSlotType.All Then
                 search += " and PMeterSlotType = " + Convert.ToInt32(BgDataCondition1.SlotComboBox1.ComboBox1.SelectedValue).ToString
             Else
                 search += " and ("
@@ -94,7 +94,7 @@ Public Class BGPrintReport
                 For i As Integer = 0 To BgDataCondition1.SlotComboBox1.ComboBox1.Items.Count - 1
                     With BgDataCondition1.SlotComboBox1.ComboBox1
                         Dim drv As System.Data.DataRowView = .Items(i)
-                        If drv.Row.ItemArray(1).ToString() <> CStr(99) Then
+                        If drv.Row.ItemArray(1).ToString() <> CStr(MeterSlotType.All) Then
                             If i <> 0 Then search += " or "
                             search += "PMeterSlotType = " + drv.Row.ItemArray(1).ToString
                         End If
@@ -121,10 +121,10 @@ Public Class BGPrintReport
             ' caller with the rows.
             findData = findData_MResult(search)
 
-            ' With the "all dates" entry (99) the query has no date bounds, so the chart's range
+            ' With the All dates entry the query has no date bounds, so the chart's range
             ' is taken from the first and last rows. Which end is the earliest depends on the sort
             ' order chosen by old2new.
-            If Convert.ToInt16(BgDataCondition1.CB_Date_Range.SelectedValue) = 99 Then
+            If Convert.ToInt16(BgDataCondition1.CB_Date_Range.SelectedValue) = DateRange.All Then
                 If findData.Rows.Count > 0 Then
                     If old2new Then
                         begin_Date = string2DateTime_Date(findData.Rows(0).Item("Mdate").ToString())
@@ -154,13 +154,13 @@ Public Class BGPrintReport
             Dim iLegendMaxCount As Single = 0
             Dim iLegendMinCount As Single = 0
             Dim iSeriesCount As Integer = 1
-            ' With all slots selected, there is one series per slot entry, less the 99 entry
+            ' With all slots selected, there is one series per slot entry, less the All entry
             ' itself. For example, 5 entries give 4 series.
-            If iSlot = 99 Then iSeriesCount = BgDataCondition1.SlotComboBox1.ComboBox1.Items.Count - 1
+            If iSlot = MeterSlotType.All Then iSeriesCount = BgDataCondition1.SlotComboBox1.ComboBox1.Items.Count - 1
             Legend_Convert(iSeriesCount, iLegendMinCount, iLegendMaxCount)
 
             Select Case BgDataCondition1.ChartGroupComboBox1.ComboBox1.SelectedIndex
-                Case 0
+                Case Chart_enum.LinearTrend
                     ' Line
                     Dim LT As New PCLinkMSChart.LinearTrend(MainForm.sDateFormat, MainForm.sTimeFormat, MainForm.MSChart_color)
 
@@ -177,12 +177,12 @@ Public Class BGPrintReport
                     Dim HiLoName() As String = {MainForm.Default.rm.GetString("Meter_display_low"), MainForm.Default.rm.GetString("Meter_display_Hi")}
                     LT.setHiLoName(HiLoName)
 
-                    ' Only language settings 9 and 20 use the tighter axis title offsets on this
-                    ' chart. The time chart uses them only for 20, and the week chart only for 9
-                    ' and 11.
-                    If My.Settings.SLang = 9 Then
+                    ' Only Thai and Vietnamese use the tighter axis title offsets on this chart. The
+                    ' time chart uses them only for Vietnamese, and the week chart only for Thai
+                    ' and Hong Kong Chinese.
+                    If My.Settings.SLang = Language.TH_th Then
                         LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -6, 3, 3, 3, para1Name & " (" & para1_Unit & ")")
-                    ElseIf My.Settings.SLang = 20 Then
+                    ElseIf My.Settings.SLang = Language.Vietnamese Then
                         LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -6, 3, 3, 3, para1Name & " (" & para1_Unit & ")")
                     Else
                         LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -2, 5, , , para1Name & " (" & para1_Unit & ")")
@@ -224,7 +224,7 @@ Public Class BGPrintReport
                     End Select
                     LT.showChart()
                     buffer = LT.getImage
-                Case 1
+                Case Chart_enum.LinearTrendByTime
                     ' Time
                     Dim LT As New PCLinkMSChart.LinearTrendByTime(MainForm.sDateFormat, MainForm.sTimeFormat, MainForm.MSChart_color)
 
@@ -237,7 +237,7 @@ Public Class BGPrintReport
                     Dim HiLoName() As String = {MainForm.Default.rm.GetString("Meter_display_low"), MainForm.Default.rm.GetString("Meter_display_Hi")}
                     LT.setHiLoName(HiLoName)
 
-                    If My.Settings.SLang = 20 Then
+                    If My.Settings.SLang = Language.Vietnamese Then
                         LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -6, 3, 3, 3, para1Name & " (" & para1_Unit & ")")
                     Else
                         LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -2, 5, , , para1Name & " (" & para1_Unit & ")")
@@ -282,7 +282,7 @@ Public Class BGPrintReport
                     End Select
                     LT.showChart()
                     buffer = LT.getImage
-                Case 2
+                Case Chart_enum.LinearTrendByWeek
                     ' Week
                     Dim WeekList As New List(Of String)
                     WeekList.Add(MainForm.Default.rm.GetString("WeekDay_2"))
@@ -305,7 +305,7 @@ Public Class BGPrintReport
                     Dim HiLoName() As String = {MainForm.Default.rm.GetString("Meter_display_low"), MainForm.Default.rm.GetString("Meter_display_Hi")}
                     LT.setHiLoName(HiLoName)
 
-                    If My.Settings.SLang = 11 OrElse My.Settings.SLang = 9 Then
+                    If My.Settings.SLang = Language.HK_ch OrElse My.Settings.SLang = Language.TH_th Then
                         LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -6, 3, 3, 3, para1Name & " (" & para1_Unit & ")")
                     Else
                         LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -2, 5, , , para1Name & " (" & para1_Unit & ")")
@@ -363,7 +363,7 @@ Public Class BGPrintReport
 
         ' The range is checked only when real dates are chosen. The "all dates" entry skips the
         ' check.
-        If Convert.ToInt16(BgDataCondition1.CB_Date_Range.SelectedValue) <> 99 Then
+        If Convert.ToInt16(BgDataCondition1.CB_Date_Range.SelectedValue) <> DateRange.All Then
             If Not checkTimeRange(BgDataCondition1.DTP_BGFrom.Value.Date, BgDataCondition1.DTP_BGTo.Value.Date) Then
                 MessageBox.Show(MainForm.Default.rm.GetString("DateRangeWrong"), MainForm.APP_Title)
                 Exit Sub

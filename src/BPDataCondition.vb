@@ -102,12 +102,12 @@ Public Class BPDataCondition
         Dim dt1 As New DataTable
         dt1.Columns.Add("name", GetType(String))
         dt1.Columns.Add("value", GetType(Integer))
-        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(1), Teldalor.PublicFunction.DateRange.Month_1)
-        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(2), Teldalor.PublicFunction.DateRange.Month_2)
-        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(3), Teldalor.PublicFunction.DateRange.halfyear)
-        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(4), Teldalor.PublicFunction.DateRange.year)
-        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(99), Teldalor.PublicFunction.DateRange.All)
-        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(100), Teldalor.PublicFunction.DateRange.Userdefine)
+        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(Teldalor.PublicFunction.DateRange.Month_1), Teldalor.PublicFunction.DateRange.Month_1)
+        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(Teldalor.PublicFunction.DateRange.Month_2), Teldalor.PublicFunction.DateRange.Month_2)
+        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(Teldalor.PublicFunction.DateRange.halfyear), Teldalor.PublicFunction.DateRange.halfyear)
+        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(Teldalor.PublicFunction.DateRange.year), Teldalor.PublicFunction.DateRange.year)
+        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(Teldalor.PublicFunction.DateRange.All), Teldalor.PublicFunction.DateRange.All)
+        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(Teldalor.PublicFunction.DateRange.Userdefine), Teldalor.PublicFunction.DateRange.Userdefine)
         CB_DataRange.DataSource = dt1
         CB_DataRange.DisplayMember = "name"
         CB_DataRange.ValueMember = "value"
@@ -139,26 +139,24 @@ Public Class BPDataCondition
         DTP_BGFrom.Visible = True
         Label4.Visible = True
         DTP_BGTo.Visible = True
-        ' Every selection first disables and reshows the pickers, so only Case 100 leaves them
-        ' editable and only Case 99 leaves them hidden.
+        ' Every selection first disables and reshows the pickers, so only Userdefine leaves them
+        ' editable and only All leaves them hidden.
         DTP_BGFrom.Enabled = False
         DTP_BGTo.Enabled = False
-        ' These Case labels must equal the values stored from PublicFunction.DateRange in
-        ' addComboBoxData, since SelectedValue comes from the "value" column.
         Select Case CInt(CB_DataRange.SelectedValue)
-            Case 1 '過去一個月
+            Case DateRange.Month_1 '過去一個月
                 DTP_BGFrom.Value = DateAdd(DateInterval.Month, -1, Today)
                 DTP_BGTo.Value = Today
-            Case 2 '過去兩個月
+            Case DateRange.Month_2 '過去兩個月
                 DTP_BGFrom.Value = DateAdd(DateInterval.Month, -2, Today)
                 DTP_BGTo.Value = Today
-            Case 3 '過去半年
+            Case DateRange.halfyear '過去半年
                 DTP_BGFrom.Value = DateAdd(DateInterval.Month, -6, Today)
                 DTP_BGTo.Value = Today
-            Case 4 '過去一年
+            Case DateRange.year '過去一年
                 DTP_BGFrom.Value = DateAdd(DateInterval.Year, -1, Today)
                 DTP_BGTo.Value = Today
-            Case 99 '所有資料
+            Case DateRange.All '所有資料
                 DTP_BGFrom.Visible = False
                 Label4.Visible = False
                 DTP_BGTo.Visible = False
@@ -166,7 +164,7 @@ Public Class BPDataCondition
 
             ' The dates stay as last set, so a user-defined range starts from the previous
             ' selection.
-            Case 100
+            Case DateRange.Userdefine
                 DTP_BGFrom.Enabled = True
                 DTP_BGTo.Enabled = True
 

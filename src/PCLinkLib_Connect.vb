@@ -1140,7 +1140,7 @@ Public Class PCLinkLib_Connect
 
                                 dr("MDate") = mt.Year & "/" & mt.Month.ToString("00") & "/" & mt.Day.ToString("00")
                                 dr("MTime") = mt.Hour.ToString("00") & ":" & mt.Minute.ToString("00")
-                                dr("PParasType") = 0
+                                dr("PParasType") = CInt(DB_PParas_Type_Enum.BG)
                                 dr("PParasSubType") = CType(rd.BloodPara2, Int32).ToString
                                 dr("PMeasuredStatus") = CInt(rd.MeasuredStatus)
                                 dr("PValue1") = rd.Value.ToString()
@@ -1153,7 +1153,7 @@ Public Class PCLinkLib_Connect
 
                                 dr("MDate") = mt.Year & "/" & mt.Month.ToString("00") & "/" & mt.Day.ToString("00")
                                 dr("MTime") = mt.Hour.ToString("00") & ":" & mt.Minute.ToString("00")
-                                dr("PParasType") = 1
+                                dr("PParasType") = CInt(DB_PParas_Type_Enum.BP)
                                 dr("PParasSubType") = "0"
                                 dr("PValue1") = rd.Systolic.ToString()
                                 dr("PValue2") = rd.Diastolic.ToString()
@@ -1165,7 +1165,7 @@ Public Class PCLinkLib_Connect
 
                                 dr("MDate") = mt.Year & "/" & mt.Month.ToString("00") & "/" & mt.Day.ToString("00")
                                 dr("MTime") = mt.Hour.ToString("00") & ":" & mt.Minute.ToString("00")
-                                dr("PParasType") = 2
+                                dr("PParasType") = CInt(DB_PParas_Type_Enum.TEMP)
                                 dr("PParasSubType") = CType(rd.ObjectType, Int32).ToString
                                 ' Temperatures are stored as tenths, so 36.6 becomes "366".
                                 dr("PValue1") = Convert.ToInt32(rd.ObjectTemperature * 10).ToString
@@ -1265,7 +1265,7 @@ Public Class PCLinkLib_Connect
 
                             dr("MDate") = mt.Year & "/" & mt.Month.ToString("00") & "/" & mt.Day.ToString("00")
                             dr("MTime") = mt.Hour.ToString("00") & ":" & mt.Minute.ToString("00")
-                            dr("PParasType") = 0
+                            dr("PParasType") = CInt(DB_PParas_Type_Enum.BG)
                             dr("PParasSubType") = CType(rd.BloodPara2, Int32).ToString
                             dr("PMeasuredStatus") = CInt(rd.MeasuredStatus)
                             dr("PValue1") = rd.Value.ToString()
@@ -1278,7 +1278,7 @@ Public Class PCLinkLib_Connect
 
                             dr("MDate") = mt.Year & "/" & mt.Month.ToString("00") & "/" & mt.Day.ToString("00")
                             dr("MTime") = mt.Hour.ToString("00") & ":" & mt.Minute.ToString("00")
-                            dr("PParasType") = 1
+                            dr("PParasType") = CInt(DB_PParas_Type_Enum.BP)
                             dr("PParasSubType") = "0"
                             dr("PValue1") = rd.Systolic.ToString()
                             dr("PValue2") = rd.Diastolic.ToString()
@@ -1290,7 +1290,7 @@ Public Class PCLinkLib_Connect
 
                             dr("MDate") = mt.Year & "/" & mt.Month.ToString("00") & "/" & mt.Day.ToString("00")
                             dr("MTime") = mt.Hour.ToString("00") & ":" & mt.Minute.ToString("00")
-                            dr("PParasType") = 2
+                            dr("PParasType") = CInt(DB_PParas_Type_Enum.TEMP)
                             dr("PParasSubType") = CType(rd.ObjectType, Int32).ToString
                             dr("PMeasuredStatus") = 0
                             dr("PValue1") = Convert.ToInt32(rd.ObjectTemperature * 10).ToString
@@ -1314,7 +1314,7 @@ Public Class PCLinkLib_Connect
                         If dt_Data.Rows.Count >= 2 AndAlso
                             dt_Data.Rows(dt_Data.Rows.Count - 2)("MDate").ToString = dt_Data.Rows(dt_Data.Rows.Count - 1)("MDate").ToString AndAlso
                             dt_Data.Rows(dt_Data.Rows.Count - 2)("MTime").ToString = dt_Data.Rows(dt_Data.Rows.Count - 1)("MTime").ToString Then
-                            If dt_Data.Rows(dt_Data.Rows.Count - 1)("PMeterSlotType").ToString = (3).ToString() Then
+                            If dt_Data.Rows(dt_Data.Rows.Count - 1)("PMeterSlotType").ToString = CInt(DB_MPMeterSlotType_Enum.Highs_and_Lows).ToString() Then
                                 bFoundRelatedBPG = True
                                 dt_Data.Rows(dt_Data.Rows.Count - 2)("SMPType") = dt_Data.Rows(dt_Data.Rows.Count - 1)("PParasSubType").ToString
                                 dt_Data.Rows(dt_Data.Rows.Count - 2)("SValue1") = dt_Data.Rows(dt_Data.Rows.Count - 1)("PValue1").ToString
