@@ -149,7 +149,7 @@ Public Class BGChartScatter
         Legend_Convert(iLegend, dLowLimit, dHiLimit)
         ' SelectedIndex is cast straight to Chart_enum, so the item order in that combo box must
         ' match the enum order.
-        Select Case (CType(CType(BgDataCondition1.ChartGroupComboBox1.ComboBox1.SelectedIndex, Integer), Chart_enum))
+        Select Case (CType(BgDataCondition1.ChartGroupComboBox1.ComboBox1.SelectedIndex, Chart_enum))
             Case Chart_enum.LinearTrend
                 Dim LT As New LinearTrend(MainForm.sDateFormat, MainForm.sTimeFormat, MainForm.MSChart_color)
                 LT.Location() = New System.Drawing.Point(3, 3)
@@ -164,12 +164,12 @@ Public Class BGChartScatter
                 ' Thai and Vietnamese use different axis title offsets from the other languages.
                 ' Keep these branches when changing the title text.
                 If My.Settings.SLang = Language.TH_th Then
-                    LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString, -6, 3, 3, 3, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
+                    LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -6, 3, 3, 3, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
 
                 ElseIf My.Settings.SLang = Language.Vietnamese Then
-                    LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString, -6, 3, 3, 3, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
+                    LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -6, 3, 3, 3, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
                 Else
-                    LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString, -2, 5, 0, 0, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
+                    LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -2, 5, 0, 0, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
                 End If
                 LT.setShowP1Para = sPara1Type
                 LT.setPara1TargetRange(dLow1, dHi1, sPara1Type & " " & MainForm.Default.rm.GetString("TargetRange"))
@@ -225,9 +225,9 @@ Public Class BGChartScatter
 
                 LTBT.setHiLoName(New String() {MainForm.Default.rm.GetString("Meter_display_low"), MainForm.Default.rm.GetString("Meter_display_Hi")})
                 If My.Settings.SLang = Language.Vietnamese Then
-                    LTBT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString, -4, 5, 0, 0, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
+                    LTBT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -4, 5, 0, 0, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
                 Else
-                    LTBT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString, -2, 5, 0, 0, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
+                    LTBT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -2, 5, 0, 0, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
                 End If
                 LTBT.setShowP1Para = sPara1Type
                 ' Readings are laid out over the hours of a single day.
@@ -296,9 +296,9 @@ Public Class BGChartScatter
 
                 LTBW.setHiLoName(New String() {MainForm.Default.rm.GetString("Meter_display_low"), MainForm.Default.rm.GetString("Meter_display_Hi")})
                 If My.Settings.SLang = Language.HK_ch OrElse My.Settings.SLang = Language.TH_th Then
-                    LTBW.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString, -6, 3, 3, 3, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
+                    LTBW.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -6, 3, 3, 3, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
                 Else
-                    LTBW.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString, -2, 5, 0, 0, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
+                    LTBW.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -2, 5, 0, 0, sPara1Type & " (" & sUnit & ")", 0, 0, 0, 0)
                 End If
                 LTBW.setShowP1Para = sPara1Type
                 LTBW.setShowAverage = MainForm.Default.rm.GetString("RAVG")

@@ -46,11 +46,10 @@ Public Class BGPrintReport
             begin_Date = BgDataCondition1.DTP_BGFrom.Value.Date
             end_Date = BgDataCondition1.DTP_BGTo.Value.Date
 
-            Dim iSlot As Integer
-            iSlot = Convert.ToInt32(BgDataCondition1.SlotComboBox1.ComboBox1.SelectedValue)
+            Dim iSlot As Integer = Convert.ToInt32(BgDataCondition1.SlotComboBox1.ComboBox1.SelectedValue)
 
             Dim search As String =
-                "" + " where UserNo = " + _
+                " where UserNo = " + _
                 dr_Now_UserProfile("UserNo").ToString + " and (PParasType = 3 or PParasType = " + CStr(DB_PParas_Type_Enum.BG) + ")"
 
             ' A single type filters on its converted subtype. "All" expands into one term for each
@@ -181,11 +180,11 @@ Public Class BGPrintReport
                     ' time chart uses them only for Vietnamese, and the week chart only for Thai
                     ' and Hong Kong Chinese.
                     If My.Settings.SLang = Language.TH_th Then
-                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -6, 3, 3, 3, para1Name & " (" & para1_Unit & ")")
+                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -6, 3, 3, 3, para1Name & " (" & para1_Unit & ")")
                     ElseIf My.Settings.SLang = Language.Vietnamese Then
-                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -6, 3, 3, 3, para1Name & " (" & para1_Unit & ")")
+                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -6, 3, 3, 3, para1Name & " (" & para1_Unit & ")")
                     Else
-                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -2, 5, , , para1Name & " (" & para1_Unit & ")")
+                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -2, 5, , , para1Name & " (" & para1_Unit & ")")
                     End If
 
                     LT.setShowP1Para = para1Name
@@ -238,9 +237,9 @@ Public Class BGPrintReport
                     LT.setHiLoName(HiLoName)
 
                     If My.Settings.SLang = Language.Vietnamese Then
-                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -6, 3, 3, 3, para1Name & " (" & para1_Unit & ")")
+                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -6, 3, 3, 3, para1Name & " (" & para1_Unit & ")")
                     Else
-                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -2, 5, , , para1Name & " (" & para1_Unit & ")")
+                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -2, 5, , , para1Name & " (" & para1_Unit & ")")
                     End If
 
                     LT.setShowP1Para = para1Name
@@ -306,9 +305,9 @@ Public Class BGPrintReport
                     LT.setHiLoName(HiLoName)
 
                     If My.Settings.SLang = Language.HK_ch OrElse My.Settings.SLang = Language.TH_th Then
-                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -6, 3, 3, 3, para1Name & " (" & para1_Unit & ")")
+                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -6, 3, 3, 3, para1Name & " (" & para1_Unit & ")")
                     Else
-                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text.ToString(), -2, 5, , , para1Name & " (" & para1_Unit & ")")
+                        LT.setAxisTitle(BgDataCondition1.ChartGroupComboBox1.ComboBox1.Text, -2, 5, , , para1Name & " (" & para1_Unit & ")")
                     End If
                     LT.setShowP1Para = para1Name
                     LT.setShowAverage = MainForm.Default.rm.GetString("RAVG")

@@ -201,7 +201,6 @@ Public Class BPDataCondition
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function selectLabelObjectMaxX() As Integer
-        Dim maxValue As Integer = 0
         Dim Tempvalue As New List(Of Integer)
         Tempvalue.Add(lb_Date.Size.Width)
         Tempvalue.Add(lb_Time.Size.Width)
@@ -214,17 +213,14 @@ Public Class BPDataCondition
         ' maximum.
         Tempvalue.Sort()
 
-        maxValue = Tempvalue(Tempvalue.Count - 1)
-
-        Return maxValue
+        Return Tempvalue(Tempvalue.Count - 1)
     End Function
     ''' <summary>
     ''' adjust all object locaion
     ''' </summary>
     ''' <remarks></remarks>
     Protected Sub AdjustObject()
-        Dim MaxX As Integer = 0
-        MaxX = selectLabelObjectMaxX()
+        Dim MaxX As Integer = selectLabelObjectMaxX()
         ' The control column starts at 190 at least. Label widths 100 and 150 give 190; widths 120
         ' and 200 give 205.
         If MaxX + 5 < 190 Then

@@ -50,10 +50,8 @@ Public Class Export
         gp.AddArc(x, ywidth - yround, xround, yround, 90, 90)
         gp.CloseAllFigures()
 
-        Dim rg = New Region(gp)
-
         ' Anything outside the region is neither drawn nor clickable.
-        Me.Region = rg
+        Me.Region = New Region(gp)
 
         gp.Dispose()
 
@@ -118,11 +116,8 @@ Public Class Export
         sfd_FileName.FileName = sFileName
         sfd_FileName.SupportMultiDottedExtensions = False
 
-        Dim dr As DialogResult
-        dr = sfd_FileName.ShowDialog
-
         ' Cancelling the file dialog keeps the previously proposed path.
-        If dr = Windows.Forms.DialogResult.OK Then
+        If sfd_FileName.ShowDialog = Windows.Forms.DialogResult.OK Then
             tb_Path.Text = sfd_FileName.FileName
         End If
     End Sub

@@ -292,7 +292,7 @@ Public Class PCLinkLib_Connect
         Dim i As Integer = 0
         Dim strPort As String = "COM" & ComPort
         If ComPort <= 0 Then
-            Dim list As New List(Of String)
+            Dim list As List(Of String)
             If bIsCable = Connectby.cable Then
                 list = PublicFunction.getTeldalor_COM_Port_List()
             Else
@@ -301,7 +301,6 @@ Public Class PCLinkLib_Connect
 
             Dim newlist As List(Of Short) = New List(Of Short)
             Dim strNumber, str As String
-            newlist.Clear()
             'accept: ["1", "2", "5"]
             '"COM8   Standard Serial over Bluetooth link (COM8)"
             For Each str In list
@@ -673,10 +672,8 @@ Public Class PCLinkLib_Connect
         Try
             If connectBaudRateType = CType(0, BaudRateType) Then
                 Dim triedBaudRateType As BaudRateType = CType(0, BaudRateType)
-                Dim allBaudRateType As BaudRateType() = CType(System.Enum.GetValues(GetType(BaudRateType)), BaudRateType())
                 Dim iStartLoop As Integer = 0
                 Dim iEndLoop As Integer = 0
-                sMeterID.ToUpper()
 
                 ' Only indexes 0 and 1 run. Raising iEndLoop up to 5 adds the other rates, and
                 ' index 5 means rate 0.
@@ -1086,7 +1083,7 @@ Public Class PCLinkLib_Connect
                 With frmDownloadState
                     .Owner = Form.ActiveForm
                     .Label1.Text = "abc"
-                    .ProgressBar1.Maximum = (iTotalRecord)
+                    .ProgressBar1.Maximum = iTotalRecord
                     .Show()
                 End With
                 Dim iprogress As Integer = 0
