@@ -34,7 +34,7 @@ Public Class PCLinkLib_Connect
         cable = 0
         V2_3 = 1
     End Enum
-    Private bIsCable As Connectby
+    Private connectWay As Connectby
     ''' <summary>
     ''' iretry is the retry count passed to every serial meter driver. iV2_V3_delay is the pause in
     ''' milliseconds used around Bluetooth connection setup.
@@ -52,9 +52,9 @@ Public Class PCLinkLib_Connect
     ''' stored.
     ''' </summary>
     Friend Function Connect2Meter(ByVal sMAC As String, ByVal Meter_ID As String, ByVal IsCable As Boolean, ByRef Successful_Port As String) As Boolean
-        bIsCable = Connectby.V2_3
+        connectWay = Connectby.V2_3
         If IsCable Then
-            bIsCable = Connectby.cable
+            connectWay = Connectby.cable
         End If
         Dim b As Boolean = ConnectMeter(sMAC, Meter_ID, Successful_Port)
         If b Then
@@ -69,7 +69,7 @@ Public Class PCLinkLib_Connect
     ''' keeps the previous MeterID.
     ''' </summary>
     Private Function ConnectMeter(ByVal sMAC As String, ByVal Meter_ID As String, ByRef Successful_Port As String) As Boolean
-        If bIsCable = Connectby.cable Then
+        If connectWay = Connectby.cable Then
             If Meter_ID.Length >= 6 Then MeterID = Meter_ID.Substring(2, 4)
             If ConnectByHID() Then Return True
             ' In cable mode sMAC holds a COM port number. An empty value or one of 12 or more
@@ -84,7 +84,7 @@ Public Class PCLinkLib_Connect
             ' other 12-character value returns False.
             If sMAC = "000000000000" OrElse sMAC.Length <> "000000000000".Length Then
                 If Meter_ID.Length >= 6 Then MeterID = Meter_ID.Substring(2, 4)
-                bIsCable = Connectby.V2_3
+                connectWay = Connectby.V2_3
                 Return ConnectByRS232(Integer.Parse(sMAC), Successful_Port)
             End If
             Return False
@@ -293,7 +293,7 @@ Public Class PCLinkLib_Connect
         Dim strPort As String = "COM" & ComPort
         If ComPort <= 0 Then
             Dim list As List(Of String)
-            If bIsCable = Connectby.cable Then
+            If connectWay = Connectby.cable Then
                 list = PublicFunction.getTeldalor_COM_Port_List()
             Else
                 list = PublicFunction.getBluetooth_COM_Port_List()
@@ -316,7 +316,7 @@ Public Class PCLinkLib_Connect
             Next
             ' Ports are tried in ascending number, and the first port that answers wins.
             newlist.Sort()
-            If bIsCable = Connectby.cable Then
+            If connectWay = Connectby.cable Then
                 For i = 0 To newlist.Count - 1
                     strPort = "COM" & newlist.Item(i)
 
@@ -339,7 +339,7 @@ Public Class PCLinkLib_Connect
         Else
             ' An explicit port is reported back even when connecting on it fails.
             Successful_Port = ComPort.ToString
-            b = connectRS232(strPort, MeterID, bIsCable)
+            b = connectRS232(strPort, MeterID, connectWay)
         End If
 
 
@@ -350,7 +350,7 @@ Public Class PCLinkLib_Connect
                 Select Case MeterID
                     Case "4243"
                         'TD-4243
-                        If bIsCable = Connectby.cable Then
+                        If connectWay = Connectby.cable Then
                             myRSConn = New RS232Connection(strPort, connectBaudRateType)
                             myMeter = New Td4243(myRSConn, 7, 50, 500, iretry)
                         Else
@@ -362,7 +362,7 @@ Public Class PCLinkLib_Connect
                         'TD-4237
                         Dim triedTD4237Connect As Boolean = False
                         Try
-                            If bIsCable = Connectby.cable Then
+                            If connectWay = Connectby.cable Then
                                 myRSConn = ConnectionManager.CreateRS232Connection(strPort, BaudRateType.Baud9600)
                                 myMeter = MeterManager.GetConnectedMeter(myRSConn)
                             Else
@@ -372,7 +372,7 @@ Public Class PCLinkLib_Connect
                             triedTD4237Connect = True
                         Catch
                             b = False
-                            If bIsCable = Connectby.cable Then
+                            If connectWay = Connectby.cable Then
                                 myRSConn.DisconnectMeter()
                             Else
                                 myRSConn_BT.DisconnectMeter()
@@ -381,7 +381,7 @@ Public Class PCLinkLib_Connect
                         If triedTD4237Connect Then
                             Try
                                 Dim cmd As Byte() = {&H51, &H24, 0, 0, 0, 0, &HA3}
-                                If bIsCable = Connectby.cable Then
+                                If connectWay = Connectby.cable Then
                                     myRSConn.SendAndReceive(cmd, 8)
                                 Else
                                     myRSConn_BT.SendAndReceive(cmd, 8)
@@ -389,7 +389,7 @@ Public Class PCLinkLib_Connect
                                 b = True
                             Catch
                                 b = False
-                                If bIsCable = Connectby.cable Then
+                                If connectWay = Connectby.cable Then
                                     myRSConn.DisconnectMeter()
                                 Else
                                     myRSConn_BT.DisconnectMeter()
@@ -398,7 +398,7 @@ Public Class PCLinkLib_Connect
                         End If
                         If b = False AndAlso triedTD4237Connect = False Then
                             Try
-                                If bIsCable = Connectby.cable Then
+                                If connectWay = Connectby.cable Then
                                     myRSConn = ConnectionManager.CreateRS232Connection(strPort, BaudRateType.Baud19200)
                                     myMeter = MeterManager.GetConnectedMeter(myRSConn)
                                 Else
@@ -408,7 +408,7 @@ Public Class PCLinkLib_Connect
                                 b = True
                             Catch
                                 b = False
-                                If bIsCable = Connectby.cable Then
+                                If connectWay = Connectby.cable Then
                                     myRSConn.DisconnectMeter()
                                 Else
                                     myRSConn_BT.DisconnectMeter()
@@ -417,7 +417,7 @@ Public Class PCLinkLib_Connect
                         End If
                         If b = False Then
                             Try
-                                If bIsCable = Connectby.cable Then
+                                If connectWay = Connectby.cable Then
                                     myRSConn = New RS232Connection(strPort, BaudRateType.Baud9600)
                                     myMeter = New Td4243(myRSConn, 7, 50, 500, iretry)
                                 Else
@@ -428,7 +428,7 @@ Public Class PCLinkLib_Connect
                                 b = myMeter.Connect
                             Catch
                                 b = False
-                                If bIsCable = Connectby.cable Then
+                                If connectWay = Connectby.cable Then
                                     myRSConn.DisconnectMeter()
                                 Else
                                     myRSConn_BT.DisconnectMeter()
@@ -436,7 +436,7 @@ Public Class PCLinkLib_Connect
                             End Try
                         End If
                     Case "4223"
-                        If bIsCable = Connectby.cable Then
+                        If connectWay = Connectby.cable Then
                             myRSConn = New RS232Connection(strPort, BaudRateType.Baud9600)
                             myMeter = New Td4243(myRSConn, 7, 50, 500, iretry)
                         Else
@@ -447,7 +447,7 @@ Public Class PCLinkLib_Connect
                     Case "4225"
                         'TD-4225
                         Try
-                            If bIsCable = Connectby.cable Then
+                            If connectWay = Connectby.cable Then
                                 myRSConn = New RS232Connection(strPort, BaudRateType.Baud19200)
                                 myMeter = New GenBgmMeter(myRSConn)
                             Else
@@ -460,7 +460,7 @@ Public Class PCLinkLib_Connect
                             b = False
                         End Try
                         If b = False Then
-                            If bIsCable = Connectby.cable Then
+                            If connectWay = Connectby.cable Then
                                 myRSConn = New RS232Connection(strPort, BaudRateType.Baud9600)
                                 myMeter = New Td4222(myRSConn, 1, 50, 1000, iretry)
                             Else
@@ -472,7 +472,7 @@ Public Class PCLinkLib_Connect
                                 b = True
                             Catch
                                 b = False
-                                If bIsCable = Connectby.cable Then
+                                If connectWay = Connectby.cable Then
                                     myRSConn.DisconnectMeter()
                                 Else
                                     myRSConn_BT.DisconnectMeter()
@@ -481,7 +481,7 @@ Public Class PCLinkLib_Connect
                         End If
                     Case "4227"
                         'TD-4227
-                        If bIsCable = Connectby.cable Then
+                        If connectWay = Connectby.cable Then
                             myRSConn = New RS232Connection(strPort, BaudRateType.Baud9600)
                             myMeter = New Td4227(myRSConn, 7, 50, 500, iretry)
                         Else
@@ -493,7 +493,7 @@ Public Class PCLinkLib_Connect
                         'TD-4222
                         'TD-4209A
                         'TD-4207
-                        If bIsCable = Connectby.cable Then
+                        If connectWay = Connectby.cable Then
                             myRSConn = New RS232Connection(strPort, BaudRateType.Baud9600)
                             myMeter = New Td4222(myRSConn, 1, 50, 1000, iretry)
                         Else
@@ -503,7 +503,7 @@ Public Class PCLinkLib_Connect
                         b = myMeter.Connect
                     Case "4238", "4253", "4255"
                         'TD-4238,TD-4253,TD-4255
-                        If bIsCable = Connectby.cable Then
+                        If connectWay = Connectby.cable Then
                             myRSConn = New RS232Connection(strPort, BaudRateType.Baud19200)
                             myMeter = New GenBgmMeter(myRSConn, 1, 50, 500, iretry)
                         Else
@@ -513,7 +513,7 @@ Public Class PCLinkLib_Connect
                         b = myMeter.Connect
                     Case "4261"
                         'TD-4261
-                        If bIsCable = Connectby.cable Then
+                        If connectWay = Connectby.cable Then
                             myRSConn = New RS232Connection(strPort, connectBaudRateType)
                             myMeter = New GenBgmMeter(myRSConn, 1, 50, 500, iretry)
                         Else
@@ -528,7 +528,7 @@ Public Class PCLinkLib_Connect
                         'TD-3215
 
                         Try
-                            If bIsCable = Connectby.cable Then
+                            If connectWay = Connectby.cable Then
                                 myRSConn = New RS232Connection(strPort, BaudRateType.Baud19200)
                                 myMeter = New Record.Td3213(myRSConn, 7, 50, 500, iretry)
                             Else
@@ -538,7 +538,7 @@ Public Class PCLinkLib_Connect
                             b = myMeter.Connect
                         Catch
                             b = False
-                            If bIsCable = Connectby.cable Then
+                            If connectWay = Connectby.cable Then
                                 myRSConn.DisconnectMeter()
                             Else
                                 myRSConn_BT.DisconnectMeter()
@@ -546,7 +546,7 @@ Public Class PCLinkLib_Connect
                         End Try
                         If b = False Then
                             Try
-                                If bIsCable = Connectby.cable Then
+                                If connectWay = Connectby.cable Then
                                     myRSConn = New RS232Connection(strPort, BaudRateType.Baud9600)
                                     myMeter = New Record.Td3213(myRSConn, 7, 50, 500, iretry)
                                 Else
@@ -556,7 +556,7 @@ Public Class PCLinkLib_Connect
                                 b = myMeter.Connect
                             Catch
                                 b = False
-                                If bIsCable = Connectby.cable Then
+                                If connectWay = Connectby.cable Then
                                     myRSConn.DisconnectMeter()
                                 Else
                                     myRSConn_BT.DisconnectMeter()
@@ -566,7 +566,7 @@ Public Class PCLinkLib_Connect
 
                     Case "3128"
                         'old TD-3128
-                        If bIsCable = Connectby.cable Then
+                        If connectWay = Connectby.cable Then
                             myRSConn = New RS232Connection(strPort, BaudRateType.Baud19200)
                             myMeter = New GenBpmMeter(myRSConn)
                         Else
@@ -579,7 +579,7 @@ Public Class PCLinkLib_Connect
                         'TD-3018
                         'TD-3026
                         Try
-                            If bIsCable = Connectby.cable Then
+                            If connectWay = Connectby.cable Then
                                 myRSConn = ConnectionManager.CreateRS232Connection(strPort, BaudRateType.Baud19200)
                                 myMeter = New GenBpmMeter(myRSConn)
                             Else
@@ -592,7 +592,7 @@ Public Class PCLinkLib_Connect
                             b = False
                         End Try
                         If b = False Then
-                            If bIsCable = Connectby.cable Then
+                            If connectWay = Connectby.cable Then
                                 myRSConn = New RS232Connection(strPort, BaudRateType.Baud9600)
                                 myMeter = New Td3018_527(myRSConn, 10, 50, 500, iretry)
                             Else
@@ -606,7 +606,7 @@ Public Class PCLinkLib_Connect
                                 myMeter.GetMemoryData(CByte(0), CByte(0))
                             Catch
                                 b = False
-                                If bIsCable = Connectby.cable Then
+                                If connectWay = Connectby.cable Then
                                     myRSConn.DisconnectMeter()
                                 Else
                                     myRSConn_BT.DisconnectMeter()
@@ -616,19 +616,19 @@ Public Class PCLinkLib_Connect
                     ' A cable connection reuses the rate found by the probe. Bluetooth waits
                     ' iV2_V3_delay before and after creating the connection.
                     Case Else
-                        If bIsCable = Connectby.cable Then
+                        If connectWay = Connectby.cable Then
                             myRSConn = ConnectionManager.CreateRS232Connection(strPort, connectBaudRateType)
                             If myRSConn IsNot Nothing Then
                                 myMeter = MeterManager.GetConnectedMeter(myRSConn)
                                 b = True
                             End If
                         Else
-                            If bIsCable = Connectby.V2_3 Then
+                            If connectWay = Connectby.V2_3 Then
                                 System.Threading.Thread.Sleep(iV2_V3_delay)
                             End If
 
                             myRSConn_BT = ConnectionManager.CreateBTRS232Connection(strPort, connectBaudRateType)
-                            If bIsCable = Connectby.V2_3 Then
+                            If connectWay = Connectby.V2_3 Then
                                 System.Threading.Thread.Sleep(iV2_V3_delay)
                             End If
                             If myRSConn_BT IsNot Nothing Then
@@ -667,7 +667,7 @@ Public Class PCLinkLib_Connect
     ''' first rate where ConnectMeter succeeds in the Shared connectBaudRateType. With a saved rate
     ''' it tries only that rate and resets it to 0 on failure, so the next call scans again.
     ''' </summary>
-    Private Function connectRS232(ByVal portName As String, ByVal sMeterID As String, bIsCable As Connectby) As Boolean
+    Private Function connectRS232(ByVal portName As String, ByVal sMeterID As String, connectWay As Connectby) As Boolean
         Dim bSuccessful As Boolean = False
         Try
             If connectBaudRateType = CType(0, BaudRateType) Then
@@ -694,7 +694,7 @@ Public Class PCLinkLib_Connect
                         ElseIf index = 5 Then
                             triedBaudRateType = CType(0, BaudRateType)
                         End If
-                        If bIsCable = Connectby.cable Then
+                        If connectWay = Connectby.cable Then
                             myRSConn = ConnectionManager.CreateRS232Connection(portName, triedBaudRateType)
                             If myRSConn Is Nothing Then
                                 bSuccessful = False
@@ -706,7 +706,7 @@ Public Class PCLinkLib_Connect
                             connectBaudRateType = triedBaudRateType
                             Exit For
                         Else
-                            If bIsCable = Connectby.V2_3 Then
+                            If connectWay = Connectby.V2_3 Then
                                 myRSConn_BT = ConnectionManager.CreateBTRS232Connection(portName, triedBaudRateType)
                                 System.Threading.Thread.Sleep(iV2_V3_delay)
 
@@ -728,7 +728,7 @@ Public Class PCLinkLib_Connect
 
                     Next
                 Catch
-                    If bIsCable = Connectby.cable Then
+                    If connectWay = Connectby.cable Then
                         If myRSConn IsNot Nothing Then
                             myRSConn.DisconnectMeter()
                         End If
@@ -743,7 +743,7 @@ Public Class PCLinkLib_Connect
             Else
                 'save baud rate
 
-                If bIsCable = Connectby.cable Then
+                If connectWay = Connectby.cable Then
 
                     myRSConn = ConnectionManager.CreateRS232Connection(portName, connectBaudRateType)
                     If myRSConn Is Nothing Then
@@ -756,7 +756,7 @@ Public Class PCLinkLib_Connect
                     End If
                 Else
                     myRSConn_BT = ConnectionManager.CreateBTRS232Connection(portName, connectBaudRateType)
-                    If bIsCable = Connectby.V2_3 Then
+                    If connectWay = Connectby.V2_3 Then
                         System.Threading.Thread.Sleep(iV2_V3_delay)
                     End If
 
@@ -772,7 +772,7 @@ Public Class PCLinkLib_Connect
             End If
         Catch
             bSuccessful = False
-            If bIsCable = Connectby.cable Then
+            If connectWay = Connectby.cable Then
                 If myRSConn IsNot Nothing Then
                     myRSConn.DisconnectMeter()
                 End If
@@ -786,7 +786,7 @@ Public Class PCLinkLib_Connect
         End Try
         ' The probe connection is always closed and cleared, even on success. Callers open their
         ' own model-specific connection afterwards, on the same port and at the saved rate.
-        If bIsCable = Connectby.cable Then
+        If connectWay = Connectby.cable Then
             If myRSConn IsNot Nothing Then
                 myRSConn.DisconnectMeter()
             End If
@@ -868,7 +868,7 @@ Public Class PCLinkLib_Connect
             bSuccessful = ConnectMeter(sMeterMAC_ComPort, MeterID, temp)
 
             If bSuccessful Then
-                If bIsCable = Connectby.cable OrElse bIsCable = Connectby.V2_3 Then
+                If connectWay = Connectby.cable OrElse connectWay = Connectby.V2_3 Then
                     Dim _userNo As MeterUserNo = CType(UserNo, MeterUserNo)
                     Dim mf As MeterInfo = myMeter.GetMeterInfo()
                     If (mf.ProjectNo = "3261") AndAlso (mf.SubModel.ToUpper = "E") Then
@@ -902,7 +902,7 @@ Public Class PCLinkLib_Connect
 
         If bSuccessful Then
             Try
-                If bIsCable = Connectby.cable OrElse bIsCable = Connectby.V2_3 Then
+                If connectWay = Connectby.cable OrElse connectWay = Connectby.V2_3 Then
                     myMeter.SetDateTime(dateTime)
                 End If
                 bSuccessful = True
@@ -1192,7 +1192,7 @@ Public Class PCLinkLib_Connect
 
             Else
 
-                If bIsCable = Connectby.cable OrElse bIsCable = Connectby.V2_3 Then
+                If connectWay = Connectby.cable OrElse connectWay = Connectby.V2_3 Then
                     readAmount_1 = myMeter.GetRecordAmount(CType(userNo, MeterUserNo))
                 End If
 
