@@ -102,12 +102,12 @@ Public Class BPDataCondition
         Dim dt1 As New DataTable
         dt1.Columns.Add("name", GetType(String))
         dt1.Columns.Add("value", GetType(Integer))
-        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(Teldalor.PublicFunction.DateRange.Month_1), Teldalor.PublicFunction.DateRange.Month_1)
-        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(Teldalor.PublicFunction.DateRange.Month_2), Teldalor.PublicFunction.DateRange.Month_2)
-        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(Teldalor.PublicFunction.DateRange.halfyear), Teldalor.PublicFunction.DateRange.halfyear)
-        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(Teldalor.PublicFunction.DateRange.year), Teldalor.PublicFunction.DateRange.year)
-        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(Teldalor.PublicFunction.DateRange.All), Teldalor.PublicFunction.DateRange.All)
-        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(Teldalor.PublicFunction.DateRange.Userdefine), Teldalor.PublicFunction.DateRange.Userdefine)
+        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(DateRange.Month_1), Teldalor.PublicFunction.DateRange.Month_1)
+        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(DateRange.Month_2), Teldalor.PublicFunction.DateRange.Month_2)
+        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(DateRange.halfyear), Teldalor.PublicFunction.DateRange.halfyear)
+        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(DateRange.year), Teldalor.PublicFunction.DateRange.year)
+        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(DateRange.All), Teldalor.PublicFunction.DateRange.All)
+        dt1.Rows.Add(Teldalor.PublicFunction.DateRange2Lang(DateRange.Userdefine), Teldalor.PublicFunction.DateRange.Userdefine)
         CB_DataRange.DataSource = dt1
         CB_DataRange.DisplayMember = "name"
         CB_DataRange.ValueMember = "value"
